@@ -161,15 +161,65 @@ Namespace Data
                               ByVal sPara As String(), _
                               ByVal sDbType() As OleDbType, _
                               ByVal sValues() As String) As Integer
+            Dim c As OdbcCommand
+            Dim Connection As OdbcConnection = DirectCast(OpenConnection(), OdbcConnection)
             Try
-                Return New OdbcCommand(sSQL, DirectCast(OpenConnection(), OdbcConnection)).ExecuteNonQuery
+                c = New OdbcCommand(sSQL, Connection)
+
+                ' As in the OLE DB overload: sValues sets the count, and ODBC binds the ? markers
+                ' by position. The values go in as strings, which the driver converts to the
+                ' column types; sDbType has no ODBC counterpart to hand on.
+                For i As Integer = 0 To UBound(sValues)
+                    c.Parameters.AddWithValue(sPara(i), sValues(i))
+                Next
+
+                Return c.ExecuteNonQuery
             Catch ex As Exception
                 clsError.FormatErrorText(ex, sSQL)
                 Return 0
+            Finally
+                Connection.Close()
             End Try
         End Function
 
         Public Overrides Function ExecuteNonQueryTransactions(ByVal sSQL() As String) As Integer
+            Dim odbcCom As OdbcCommand = New OdbcCommand
+            Dim myConn As OdbcConnection = Nothing
+            Dim myTrans As OdbcTransaction = Nothing
+
+            Dim RowCount As Integer
+            Dim i As Integer
+
+            Try
+                ' OpenConnection returns the connection already open.
+                myConn = DirectCast(OpenConnection(), OdbcConnection)
+                Try
+                    myTrans = myConn.BeginTransaction(IsolationLevel.ReadCommitted)
+
+                    odbcCom.Connection = myConn
+                    odbcCom.Transaction = myTrans
+                    For i = LBound(sSQL) To UBound(sSQL)
+                        odbcCom.CommandText = sSQL(i)
+                        RowCount = RowCount + odbcCom.ExecuteNonQuery()
+                    Next
+
+                    myTrans.Commit()
+                Catch e As Exception
+                    Try
+                        myTrans.Rollback()
+                    Catch
+                    End Try
+
+                    Return -1   'indicates failure
+                Finally
+                    myConn.Close()
+                End Try
+            Catch ex As Exception
+                clsError.FormatErrorText(ex, sSQL(i))
+                Return -1
+            End Try
+
+            Return RowCount
         End Function
 
         Public Overrides Function ExecuteScalar(ByVal sSQL As String) As Long
