@@ -72,6 +72,12 @@ Public Module clsLogToFile 'Write to log file b/c cannot write to System Log (to
                     If sMsg <> String.Empty Then srHandle.Write("Message: " & sMsg & vbNewLine)
                     srHandle.Write("Date/Time: " & DateTime.Now().ToString(sDateFormat) & vbNewLine)
                     srHandle.Write("------------------------------------------------------------------------------------------" & vbNewLine)
+                Case Title.Common_Error, Title.RunTime, Title.DEBUG_LOG, Title.SYSTEM_ERROR_LOG
+                    srHandle.Write("Log Type: " & iTitle.ToString & vbNewLine)
+                    If sMsg <> String.Empty Then srHandle.Write("Message: " & sMsg & vbNewLine)
+                    If stkTrace <> String.Empty Then srHandle.Write("StackTrace: " & stkTrace & vbNewLine)
+                    srHandle.Write("Date/Time: " & DateTime.Now().ToString(sDateFormat) & vbNewLine)
+                    srHandle.Write("------------------------------------------------------------------------------------------" & vbNewLine)
                 Case Title.EndProg
                     srHandle.Write("Log Type: End" & vbNewLine)
                     If sMsg <> String.Empty Then srHandle.Write("Message: " & sMsg & vbNewLine)
@@ -188,5 +194,9 @@ Public Module clsLogToFile 'Write to log file b/c cannot write to System Log (to
         Warn
         Info
         Trace
+        Common_Error
+        RunTime
+        DEBUG_LOG
+        SYSTEM_ERROR_LOG
     End Enum
 End Module

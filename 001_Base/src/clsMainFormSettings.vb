@@ -171,6 +171,16 @@ Public Class clsMainFormSettings
         ' Existing settings keep their value and attributes. DfltValueObj must not be Nothing,
         ' because its type becomes the setting's type.
         Dim oMySetngs As My.MySettings = My.MySettings.Default
+        ' Mono's settings provider hands back each stored setting it was not told of as a value with
+        ' no type, which cannot be read; it is dropped here, and its stored text is given to the
+        ' property added below.
+        Dim oStored As System.Configuration.SettingsPropertyValue = oMySetngs.PropertyValues(SetngNameStr)
+        If oStored IsNot Nothing AndAlso oStored.Property.PropertyType Is Nothing Then
+            oMySetngs.PropertyValues.Remove(SetngNameStr)
+            oMySetngs.Properties.Remove(SetngNameStr)
+        Else
+            oStored = Nothing
+        End If
         ' Get the settings
         If oMySetngs.Properties(SetngNameStr) Is Nothing Then
             Dim colSetngAttrs As System.Configuration.SettingsAttributeDictionary = New Configuration.SettingsAttributeDictionary()
@@ -194,6 +204,9 @@ Public Class clsMainFormSettings
                 oMySetngs.Providers("LocalFileSettingsProvider"), _
                 False, Nothing, Configuration.SettingsSerializeAs.String, colSetngAttrs, True, True)
             oMySetngs.Properties.Add(oSetngProps)
+            If oStored IsNot Nothing Then
+                oMySetngs.PropertyValues.Add(New System.Configuration.SettingsPropertyValue(oSetngProps) With {.SerializedValue = oStored.SerializedValue})
+            End If
 
             ' Reading Item loads any stored value. When nothing is stored, the value passed in
             ' becomes the current value.

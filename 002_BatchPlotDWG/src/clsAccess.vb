@@ -1,30 +1,37 @@
 Imports Base
+Imports Base.Business
+
+#Region "Class clsAccess"
 
 Public Class clsAccess
-    Inherits Base.Business.BusinessObject
+    Inherits BusinessObject
+
+    ''' <summary>
+    ''' The connection string and the data access class name ("DataAccessOdbc" or "DataAccessOleDb")
+    ''' are handed on to BusinessObject.
+    ''' </summary>
+    Public Sub New(ByRef sConnectionString As String, ByRef sDataAccessClass As String)
+        MyBase.New(sConnectionString, sDataAccessClass)
+    End Sub
 
 #Region "DATABASE ACCESS"
 
     Public Function GetMDBdata(ByRef sAccessTableName As String, ByRef sAccessFieldName As String) As DataTable
 
-        ' Closing brackets in the field name are doubled so it stays one bracketed identifier; the
-        ' table name goes in as given. Rows equal to the empty string are dropped, and so are
-        ' NULLs, since a comparison with NULL is never true.
-        Dim sSQL As String = " SELECT  " _
-        & "[" & Replace(sAccessFieldName, "]", "]]") & "]" _
-        & "  FROM  " & sAccessTableName _
-        & " WHERE  " _
-        & "[" & Replace(sAccessFieldName, "]", "]]") & "]" _
-        & " <> " _
-        & "'" & "' "
+        ' Closing brackets in the field name are doubled so it stays one bracketed identifier, and a
+        ' missing name becomes empty; the table name goes in as given. Rows equal to the empty
+        ' string are dropped, and so are NULLs, since a comparison with NULL is never true.
+        Dim sField As String = If(sAccessFieldName Is Nothing, "", sAccessFieldName.Replace("]", "]]"))
+        Dim sSQL As String = " SELECT  [" & sField & "]  FROM  " & sAccessTableName & " WHERE  [" & sField & "] <> '' "
 
-        TableName = sAccessTableName
+        Me.TableName = sAccessTableName
 
         ' Any failure is formatted and turned into Nothing, so callers must test the result for
         ' Nothing instead of catching.
         Try
-            If GetDataSet(sSQL) IsNot Nothing Then
-                Return GetDataSet(sSQL).Tables(0)
+            Dim aDS As DataSet = GetDataSet(sSQL)
+            If aDS IsNot Nothing Then
+                Return aDS.Tables(0)
             Else
                 Return Nothing
             End If
@@ -49,5 +56,6 @@ Public Class clsAccess
 
 #End Region
 
-
 End Class
+
+#End Region
