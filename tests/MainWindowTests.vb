@@ -29,19 +29,64 @@ Public Class MainWindowTests
     End Sub
 
     ''' <summary>
-    ''' LicenseForm's Validate ends in a MsgBox either way, so the check it makes is run here on the
-    ''' typed key instead of the click: the key is refused, none is saved, btnr stays.
+    ''' Closes each message box the code shows (MsgBox waits for a click), counting them.
     ''' </summary>
+    Private Class MessageBoxCloser
+        Implements IDisposable
+        Private WithEvents m_oTimer As New Timer With {.Interval = 100, .Enabled = True}
+        Public iClosed As Integer
+
+        Private Sub m_oTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_oTimer.Tick
+            For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList
+                If frm.GetType.Name.Contains("MessageBox") Then
+                    iClosed += 1
+                    frm.Close()
+                End If
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            m_oTimer.Dispose()
+        End Sub
+    End Class
+
     <Fact>
     Public Sub WrongKey_IsRefused()
         Dim oForm As Form1 = StartMainWindow()
         Try
-            Using frmLicense As New LicenseForm
-                frmLicense.txtl.Text = "0000-1111-2222-3333"
-                Assert.Equal("", LicenseState.c)
-                Assert.NotEqual(LicenseState.hs, LicenseState.SymmCrypto.d(frmLicense.txtl.Text, LicenseState.chd))
+            Using frmLicense As New LicenseForm, oCloser As New MessageBoxCloser
+                frmLicense.Show()
+                frmLicense.txtl.Text = LicenseState.SymmCrypto.e("not this machine", LicenseState.chd)
+                frmLicense.btnv.PerformClick()
+                Assert.Equal(1, oCloser.iClosed)
+                Assert.True(frmLicense.Visible)
             End Using
+            Assert.Equal("", LicenseState.c)
             Assert.True(oForm.btnr.Visible)
+        Finally
+            oForm.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ResultsGrid_IsExportedToExcel()
+        Dim oForm As Form1 = StartMainWindow()
+        Try
+            Dim dt As New DataTable
+            dt.Columns.Add("Path and File Name")
+            dt.Columns.Add("Status")
+            dt.Rows.Add("A.dwg", "Read OK.")
+            dt.Rows.Add("B.dwg", "File not found.")
+            oForm.UserDGV1_BatchResults.DataGridView1.DataSource = dt
+            Using oCloser As New MessageBoxCloser
+                oForm.UserDGV1_BatchResults.btnExportToExcel.PerformClick()
+                Assert.Equal(1, oCloser.iClosed)
+            End Using
+            Dim oSheet As Object = CreateObject("Excel.Application").ActiveWorkbook.Sheets("1")
+            Assert.Equal("Status", oSheet.Cells(1, 2).Value)
+            Assert.True(oSheet.Cells(1, 2).Font.Bold)
+            Assert.Equal("File not found.", oSheet.Cells(3, 2).Value)
+            Assert.Equal("Exit", oForm.btnExit.Text)
         Finally
             oForm.Close()
         End Try

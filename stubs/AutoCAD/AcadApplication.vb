@@ -221,6 +221,7 @@ Public Class AcadDocument
     Public ReadOnly Property PlotConfigurations As New AcadPlotConfigurations
     Public ReadOnly Property SelectionSets As New AcadSelectionSets
     Public ReadOnly Property Plot As New AcadPlot
+    Public ReadOnly Property Application As New AcadApplication
 
     Public Sub New()
         For Each o As AcadObject In New AcadObject() {Layouts, Blocks, PlotConfigurations, SelectionSets, Plot}
