@@ -1,6 +1,9 @@
 Imports System.Windows.Forms
 Imports Batch_Plot_DWG
 
+' The tests share My.Settings and the stand-ins' process-wide state, so they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The main window as the program starts it (Form1's default instance, with its Load), beside the
 ''' AutoCAD stand-in, inside a fresh trial.

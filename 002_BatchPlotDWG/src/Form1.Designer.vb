@@ -179,8 +179,10 @@
         Me.Label4.Text = "Plot offset X, Y"
         Me.txtPlotOffset_X.Bounds = New Rectangle(310, 107, 55, 20)
         Me.txtPlotOffset_X.Name = "txtPlotOffset_X"
+        Me.txtPlotOffset_X.Text = "0"
         Me.txtPlotOffset_Y.Bounds = New Rectangle(372, 107, 55, 20)
         Me.txtPlotOffset_Y.Name = "txtPlotOffset_Y"
+        Me.txtPlotOffset_Y.Text = "0"
         Me.tabJobs.Controls.AddRange(New Control() {Me.tabPlot, Me.tabExport, Me.tabZip, Me.tabSystemVariables, Me.tabPurgeAndAudit, Me.tabListBlockDefinitions, Me.tabRenameBlockDefinitions, Me.tabListBlockReferences, Me.tabReplaceBlocks, Me.tabArrangeBlocks, Me.tabInsertAllBlocks, Me.tabListXData, Me.tabImportPageSetups})
         Me.tabJobs.Bounds = New Rectangle(12, 210, 876, 200)
         Me.tabJobs.Name = "tabJobs"
@@ -226,6 +228,7 @@
         Me.Label5.Text = "Copies"
         Me.txtNumberCopies.Bounds = New Rectangle(90, 6, 40, 20)
         Me.txtNumberCopies.Name = "txtNumberCopies"
+        Me.txtNumberCopies.Text = "1"
         Me.chkUse_Spooler.Bounds = New Rectangle(6, 32, 220, 17)
         Me.chkUse_Spooler.Name = "chkUse_Spooler"
         Me.chkUse_Spooler.Text = "Use the spooler"

@@ -568,7 +568,7 @@ Public Class clsBatch
 
     ''' <summary>
     ''' Zips the listed files, either one archive per file or one archive for all. Drawings are not
-    ''' opened. A new zip object is created for each run.
+    ''' opened. A new zip object is created for each run, and for each file when zipped individually.
     ''' </summary>
     Public Function StartBatchZip() As Boolean
 
@@ -618,6 +618,7 @@ Public Class clsBatch
                 'Delete the path from the variable.
                 Me.sZipFileName = System.IO.Path.GetFileName(Me.sZipFileName)
                 'Zip the file.
+                m_cIonicZip = New clsIonicZip
                 sError = m_cIonicZip.DoZip(sGetFiles, Me.sZipFileLocation & Me.sZipFileName)
                 If sError = "" Then
                     dtFiles.Rows(i)("Status") = "Zipped OK."

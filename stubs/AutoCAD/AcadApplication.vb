@@ -86,6 +86,14 @@ End Module
 Public Class AcadApplication
     Friend Shared ReadOnly m_oDocs As New AcadDocuments
 
+    ' The drawings open when AutoCAD starts: ACAD_STANDIN_DRAWINGS, separated by IO.Path.PathSeparator,
+    ' opened in that order; the last one is active.
+    Shared Sub New()
+        For Each sPath In (Environment.GetEnvironmentVariable("ACAD_STANDIN_DRAWINGS") & "").Split({IO.Path.PathSeparator}, StringSplitOptions.RemoveEmptyEntries)
+            m_oDocs.Open(sPath)
+        Next
+    End Sub
+
     Public ReadOnly Property Documents As AcadDocuments = m_oDocs
 
     Public ReadOnly Property ActiveDocument As AcadDocument
@@ -360,7 +368,10 @@ Public Class AcadDocument
     Public Function GetVariable(Name As String) As Object
         Select Case Name.ToUpper
             Case "DWGNAME" : Return _Name
-            Case "DWGPREFIX" : Return FullName.Substring(0, FullName.Length - _Name.Length)
+            Case "DWGPREFIX"
+                ' A drawing never saved answers with the current folder.
+                If FullName = "" Then Return Environment.CurrentDirectory.TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar
+                Return FullName.Substring(0, FullName.Length - _Name.Length)
             Case "CTAB" : Return m_oActive.Name
             Case "TILEMODE" : Return CShort(ActiveSpace)
             Case "ACADVER" : Return "24.1s"
