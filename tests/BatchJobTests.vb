@@ -3,10 +3,11 @@ Imports System.Xml.Linq
 Imports Batch_Plot_DWG
 
 ''' <summary>
-''' The batch jobs of clsBatch, run as the main window runs them over two drawings of the file list
-''' (A and B): each has BLK_A (a line and the attribute TAG) referenced in model space (TAG holds the
-''' drawing's name) and in Layout1, BLK_EMPTY referenced in model space, BLK_UNUSED referenced nowhere,
-''' a line with XData of MYAPP and the page setup "&lt;name&gt; Setup" on A3.
+''' The batch jobs as a user runs them: the two drawings A and B in the Drawing Files list, the job's
+''' tab and its fields filled, then Start. Each drawing has BLK_A (a line and the attribute TAG)
+''' referenced in model space (TAG holds the drawing's name) and in Layout1, BLK_EMPTY referenced in
+''' model space, BLK_UNUSED referenced nowhere, a line with XData of MYAPP and the page setup
+''' "&lt;name&gt; Setup" on A3.
 ''' </summary>
 <Collection("AutoCAD")>
 Public Class BatchJobTests
@@ -24,13 +25,10 @@ Public Class BatchJobTests
         CloseAll(False)
         m_sA = MakeDrawing("A")
         m_sB = MakeDrawing("B")
-        Dim oTabs As Object = Ctl("tabFileSelection")
-        For Each oPage As TabPage In oTabs.TabPages
-            If oPage.Text <> "Active Drawing" AndAlso oPage.Text <> "All Open Drawings" Then oTabs.SelectedTab = oPage
-        Next
-        Ctl("btnExit").Text = "Stop"
-        Ctl("txtPlotOffset_X").Text = "0"
-        Ctl("txtPlotOffset_Y").Text = "0"
+        m_oForm.Show()
+        m_oForm.tabFileSelection.SelectedTab = m_oForm.tabDrawingFiles
+        m_oForm.lstFiles.Items.Clear()
+        m_oForm.lstFiles.Items.AddRange({m_sA, m_sB})
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -43,23 +41,14 @@ Public Class BatchJobTests
     <Fact>
     Public Sub Plot_PlotsEachDrawingOnTheDevice()
         Environment.SetEnvironmentVariable("ACAD_STANDIN_PLOTLOG_DIR", m_sFolder)
-        Dim oBatch As clsBatch = NewBatch(m_sA, m_sB)
-        oBatch.dtFiles.Columns.Add("Status", GetType(String))
-        oBatch.dtFiles.Columns.Add("Date", GetType(Date))
-        For Each dr As DataRow In oBatch.dtFiles.Rows
-            dr("Status") = "Pending."
-        Next
-        oBatch.sPrinterName = "DWG To PDF.pc3"
-        oBatch.sPaperName = A3
-        oBatch.iPlotArea = AcPlotType.acExtents
-        oBatch.iNumberCopies = 1
-        Ctl("Option21").Checked = True
-        oBatch.m_cntrPrintSheetOptions = Ctl("Option21").Parent.Controls
-        Ctl("radAutoSelectOrientation").Checked = True
-        Ctl("chkUse_Spooler").Checked = False
+        m_oForm.cboPlotDevice.Text = "DWG To PDF.pc3"
+        m_oForm.cboPaper.Text = A3
+        m_oForm.cboPlotArea.SelectedIndex = AcPlotType.acExtents
+        m_oForm.Option21.Checked = True
+        m_oForm.radAutoSelectOrientation.Checked = True
+        m_oForm.chkUse_Spooler.Checked = False
 
-        Assert.True(oBatch.StartBatchPrint())
-        Assert.Equal("Printed OK.|Printed OK.", Statuses(oBatch))
+        Assert.Equal("Printed OK.|Printed OK.", Statuses(Start(m_oForm.tabPlot)))
         Dim sLog() As String = File.ReadAllLines(Path.Combine(m_sFolder, "AcadPlot.log"))
         Assert.Equal(2, sLog.Length)
         Assert.StartsWith("Drawing=" & m_sA & ";Layout=Model;Copies=1;ConfigName=DWG To PDF.pc3;CanonicalMediaName=" & A3, sLog(0))
@@ -69,42 +58,40 @@ Public Class BatchJobTests
 
     <Fact>
     Public Sub Export_WritesAFileForEachDrawing()
-        Dim oBatch As clsBatch = NewBatch(m_sA, m_sB)
-        oBatch.sPrinterName = "DWG To DXF"
-        oBatch.sPaperName = "A4"
-        oBatch.sExportedFileLocation = m_sFolder & Path.DirectorySeparatorChar
+        m_oForm.cboPlotDevice.Text = "DWG To DXF"
+        m_oForm.cboPaper.Text = "A4"
+        m_oForm.chkUseDrawingFolderExport.Checked = False
+        m_oForm.txtExportFolder.Text = m_sFolder
 
-        Assert.True(oBatch.StartBatchExport())
-        Assert.Equal("Exported OK.|Exported OK.", Statuses(oBatch))
+        Assert.Equal("Exported OK.|Exported OK.", Statuses(Start(m_oForm.tabExport)))
         Assert.Contains("AcDbBlockReference", File.ReadAllText(Path.Combine(m_sFolder, "A.dxf")))
         Assert.True(File.Exists(Path.Combine(m_sFolder, "B.dxf")))
     End Sub
 
     <Fact>
-    Public Sub Zip_PutsTheDrawingsInOneArchive()
-        Dim oBatch As clsBatch = NewBatch(m_sA, m_sB)
-        oBatch.sZipFileLocation = m_sFolder & Path.DirectorySeparatorChar
-        oBatch.sZipFileName = "Drawings"
+    Public Sub Zip_PutsEachDrawingInItsOwnArchiveOrAllInOne()
+        m_oForm.txtZipFolder.Text = m_sFolder
+        m_oForm.chkZipIndividually.Checked = True
 
-        Assert.True(oBatch.StartBatchZip())
-        Assert.Equal("Zipped OK.|Zipped OK.", Statuses(oBatch))
-        Using oZip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(Path.Combine(m_sFolder, "Drawings.zip"))
-            Assert.Equal({"A.dwg", "B.dwg"}, oZip.EntryFileNames.OrderBy(Function(s) s))
-        End Using
+        Assert.Equal("Zipped OK.|Zipped OK.", Statuses(Start(m_oForm.tabZip)))
+        Assert.Equal({"A.dwg"}, ZipEntries("A.zip"))
+        Assert.Equal({"B.dwg"}, ZipEntries("B.zip"))
+
+        m_oForm.chkZipIndividually.Checked = False
+        m_oForm.txtZipFileName.Text = "Drawings"
+        Assert.Equal("Zipped OK.|Zipped OK.", Statuses(Start(m_oForm.tabZip)))
+        Assert.Equal({"A.dwg", "B.dwg"}, ZipEntries("Drawings.zip"))
     End Sub
 
     <Fact>
     Public Sub SystemVariables_ListsEachVariableOfTheShippedList()
-        Dim sList As String = SourceFile("002_BatchPlotDWG/src/System_Variables.xml")
-        Dim oBatch As clsBatch = NewBatch(m_sA, m_sB)
+        Dim dtResults As DataTable = Start(m_oForm.tabSystemVariables)
 
-        Assert.True(oBatch.StartBatch_System_Variables(sList.Substring(0, sList.Length - 4)))
-        Assert.Equal("Read OK.|Read OK.", Statuses(oBatch))
         Dim dsList As New DataSet
-        dsList.ReadXml(sList)
-        Assert.Equal(2 * dsList.Tables("Data").Rows.Count, Results.Rows.Count)
-        Assert.Equal("1", Results.Select("[Variable Name] = 'INSUNITS'")(1)("Value 1"))
-        Dim drMin As DataRow = Results.Select("[Variable Name] = 'EXTMIN'")(0)
+        dsList.ReadXml(Base.clsUtil.GetApplicationDirectoryPath & "System_Variables.xml")
+        Assert.Equal(2 * dsList.Tables("Data").Rows.Count, dtResults.Rows.Count)
+        Assert.Equal("1", dtResults.Select("[Variable Name] = 'INSUNITS'")(1)("Value 1"))
+        Dim drMin As DataRow = dtResults.Select("[Variable Name] = 'EXTMIN'")(0)
         Assert.Equal(m_sA & "|0|0|0", Cells(drMin, "Path and File Name", "Value 1", "Value 2", "Value 3"))
     End Sub
 
@@ -113,13 +100,11 @@ Public Class BatchJobTests
         Dim xeDrawing As XElement = XElement.Load(m_sA)
         xeDrawing.Elements("Block").First(Function(x) x.@Name = "*Model_Space").Add(<AcDbBlockReference Handle="FFFF" Block="BLK_GONE"/>)
         xeDrawing.Save(m_sA)
-        Dim oBatch As clsBatch = NewBatch(m_sA, m_sB)
-        Ctl("chkPurgeAll").Checked = True
-        Ctl("chkAuditAndFixErrors").Checked = True
-        Ctl("chkPurgeAllAgain").Checked = True
+        m_oForm.chkPurgeAll.Checked = True
+        m_oForm.chkAuditAndFixErrors.Checked = True
+        m_oForm.chkPurgeAllAgain.Checked = True
 
-        Assert.True(oBatch.StartBatch_Purge_And_Audit())
-        Assert.Equal("Processed OK.|Processed OK.", Statuses(oBatch))
+        Assert.Equal("Processed OK.|Processed OK.", Statuses(Start(m_oForm.tabPurgeAndAudit)))
         For Each sPath As String In {m_sA, m_sB}
             Dim oDoc As Object = m_oAcad.Documents.Open(sPath, True)
             Assert.Equal("BLK_A,BLK_EMPTY", BlockNames(oDoc))
@@ -129,15 +114,14 @@ Public Class BatchJobTests
 
     <Fact>
     Public Sub ListBlockDefinitions_ListsEachDefinitionAndItsEntities()
-        Dim oBatch As clsBatch = NewBatch(m_sA, m_sB)
-        Ctl("chkListBlockDefinitions_ListEntitiesPropertiesInsideBlocks").Checked = True
+        m_oForm.chkListBlockDefinitions_ListEntitiesPropertiesInsideBlocks.Checked = True
+        m_oForm.chkListBlockDefinitions_DetectEmptyBlockDefinition.Checked = False
 
-        Assert.True(oBatch.StartBatch_List_Block_Definitions())
-        Assert.Equal("Read OK.|Read OK.", Statuses(oBatch))
-        Dim drBlock As DataRow = Results.Select("[Path and File Name] = '" & m_sB & "' AND [Block definition name] = 'BLK_A' AND [Object name] IS NULL").Single
+        Dim dtResults As DataTable = Start(m_oForm.tabListBlockDefinitions)
+        Dim drBlock As DataRow = dtResults.Select("[Path and File Name] = '" & m_sB & "' AND [Block definition name] = 'BLK_A' AND [Object name] IS NULL").Single
         Assert.Equal("2|False", Cells(drBlock, "Number of entities in block", "Is Layout"))
-        Assert.Equal(2, Results.Select("[Block definition name] = 'BLK_A' AND [Object name] = 'AcDbAttributeDefinition'").Length)
-        Assert.Equal(2, Results.Select("[Block definition name] = 'BLK_UNUSED' AND [Object name] = 'AcDbLine' AND [Layer] = '0'").Length)
+        Assert.Equal(2, dtResults.Select("[Block definition name] = 'BLK_A' AND [Object name] = 'AcDbAttributeDefinition'").Length)
+        Assert.Equal(2, dtResults.Select("[Block definition name] = 'BLK_UNUSED' AND [Object name] = 'AcDbLine' AND [Layer] = '0'").Length)
     End Sub
 
     <Fact>
@@ -152,15 +136,14 @@ Public Class BatchJobTests
         Dim sBook As String = Path.Combine(m_sFolder, "Names.xls")
         oBook.SaveAs(sBook)
         oBook.Close(False)
-        Ctl("txtRenameBlockDefinitions_ExcelFile").Text = sBook
-        Ctl("txtRenameBlockDefinitions_Sheet").Text = oSheet.Name
-        Ctl("txtRenameBlockDefinitions_OldNameColumn").Text = "A"
-        Ctl("txtRenameBlockDefinitions_NewNameColumn").Text = "B"
-        Dim oBatch As clsBatch = NewBatch(m_sA, m_sB)
+        m_oForm.txtRenameBlockDefinitions_ExcelFile.Text = sBook
+        m_oForm.txtRenameBlockDefinitions_Sheet.Text = oSheet.Name
+        m_oForm.txtRenameBlockDefinitions_OldNameColumn.Text = "A"
+        m_oForm.txtRenameBlockDefinitions_NewNameColumn.Text = "B"
 
-        Assert.True(oBatch.StartBatch_Rename_Block_Definitions())
-        Assert.Equal(2, Results.Select("[Old block definition name] = 'BLK_A' AND [New block definition name] = 'BLK_RENAMED' AND [Status] = 'Renamed.'").Length)
-        Assert.Equal(2, Results.Rows.Count)
+        Dim dtResults As DataTable = Start(m_oForm.tabRenameBlockDefinitions)
+        Assert.Equal(2, dtResults.Select("[Old block definition name] = 'BLK_A' AND [New block definition name] = 'BLK_RENAMED' AND [Status] = 'Renamed.'").Length)
+        Assert.Equal(2, dtResults.Rows.Count)
         CloseAll(True)
         Dim oDoc As Object = m_oAcad.Documents.Open(m_sA, True)
         Assert.Equal("BLK_EMPTY,BLK_RENAMED,BLK_UNUSED", BlockNames(oDoc))
@@ -169,31 +152,27 @@ Public Class BatchJobTests
 
     <Fact>
     Public Sub ListBlockReferences_ListsEachReferenceWithItsAttributes()
-        Dim oBatch As clsBatch = NewBatch(m_sA, m_sB)
-        Ctl("chkListBlockReferences_ListAttributes").Checked = True
+        m_oForm.chkListBlockReferences_ListAttributes.Checked = True
+        m_oForm.chkListBlockReferences_DetectEmptyBlockReferences.Checked = False
 
-        Assert.True(oBatch.StartBatch_List_Block_References())
-        Assert.Equal("Read OK.|Read OK.", Statuses(oBatch))
-        Assert.Equal(10, Results.Rows.Count)
-        Dim drRef As DataRow = Results.Select("[Path and File Name] = '" & m_sB & "' AND [Model or Paper Space] = 'Model' AND [Attribute tag] = 'TAG'").Single
+        Dim dtResults As DataTable = Start(m_oForm.tabListBlockReferences)
+        Assert.Equal(10, dtResults.Rows.Count)
+        Dim drRef As DataRow = dtResults.Select("[Path and File Name] = '" & m_sB & "' AND [Model or Paper Space] = 'Model' AND [Attribute tag] = 'TAG'").Single
         Assert.Equal("BLK_A|B|50|55", Cells(drRef, "Block reference name", "Attribute text", "X min WCS coordinate", "X center block WCS coordinate"))
-        Assert.Equal(2, Results.Select("[Model or Paper Space] = 'Layout1' AND [Attribute tag] IS NULL").Length)
+        Assert.Equal(2, dtResults.Select("[Model or Paper Space] = 'Layout1' AND [Attribute tag] IS NULL").Length)
     End Sub
 
     <Fact>
     Public Sub ReplaceBlocks_ReplacesTheReferencesWithTheSourceDefinitions()
-        Dim sSource As String = MakeDrawing("Source", 2)
-        Dim oBatch As clsBatch = NewBatch(m_sA, m_sB)
-        Ctl("txtReplaceBlocks_SourceDrawing").Text = sSource
-        For Each sName As String In {"chkReplaceBlocks_ModelSpace", "chkReplaceBlocks_AllPaperSpaces", "radReplaceBlocks_PreserveExistingAttValues", "chkReplaceBlocks_DeleteMatchedReferences", "chkReplaceBlocks_DeleteMatchedDefinitions"}
-            Ctl(sName).Checked = True
+        m_oForm.txtReplaceBlocks_SourceDrawing.Text = MakeDrawing("Source", 2)
+        For Each chk As Object In {m_oForm.chkReplaceBlocks_ModelSpace, m_oForm.chkReplaceBlocks_AllPaperSpaces, m_oForm.radReplaceBlocks_PreserveExistingAttValues, m_oForm.chkReplaceBlocks_DeleteMatchedReferences, m_oForm.chkReplaceBlocks_DeleteMatchedDefinitions}
+            chk.Checked = True
         Next
-        Ctl("txtReplaceBlocks_Suffix").Text = "_NEW"
+        m_oForm.txtReplaceBlocks_Suffix.Text = "_NEW"
 
-        Assert.True(oBatch.StartBatch_Replace_Blocks())
-        Assert.Equal("Read OK.|Read OK.", Statuses(oBatch))
-        Assert.Equal(4, Results.Select("[Status] = 'Replaced by BLK_A_NEW.'").Length)
-        Assert.Equal(6, Results.Select("[Status] = 'Definition deleted.'").Length)
+        Dim dtResults As DataTable = Start(m_oForm.tabReplaceBlocks)
+        Assert.Equal(4, dtResults.Select("[Status] = 'Replaced by BLK_A_NEW.'").Length)
+        Assert.Equal(6, dtResults.Select("[Status] = 'Definition deleted.'").Length)
         CloseAll(True)
         Dim oDoc As Object = m_oAcad.Documents.Open(m_sB, True)
         Assert.Equal("BLK_A_NEW,BLK_EMPTY_NEW,BLK_UNUSED_NEW", BlockNames(oDoc))
@@ -204,10 +183,7 @@ Public Class BatchJobTests
 
     <Fact>
     Public Sub ArrangeBlocks_LaysTheReferencesOutInOrder()
-        Dim oBatch As clsBatch = NewBatch(m_sA, m_sB)
-
-        Assert.True(oBatch.StartBatch_Arrange_Blocks())
-        Assert.Equal("2 blocks found.|2 blocks found.", Statuses(oBatch))
+        Assert.Equal("2 blocks found.|2 blocks found.", Statuses(Start(m_oForm.tabArrangeBlocks)))
         CloseAll(True)
         Dim oDoc As Object = m_oAcad.Documents.Open(m_sA, True)
         Dim oBlockA As Object = oDoc.ModelSpace.Item(0).InsertionPoint
@@ -222,19 +198,16 @@ Public Class BatchJobTests
         oDynamic.AddLine(Pt(0, 0), Pt(2, 2))
         oDynamic.AddDynamicProperty("Visibility1", "On", New Object() {"On", "Off"})
         oDoc.Close(True)
-        Dim oBatch As clsBatch = NewBatch(m_sA, m_sB)
-        Ctl("txtInsertAllBlocks_OffsetBetweenBlocks").Text = "5"
-        Ctl("txtInsertAllBlocks_OffsetBetweenBlocksAndBlocksNames").Text = "2"
-        Ctl("txtInsertAllBlocks_OffsetBetweenDynamicBlocksStates").Text = "10"
-        Ctl("txtInsertAllBlocks_Height_BlockName").Text = "1"
-        Ctl("txtInsertAllBlocks_Height_BlockState").Text = "0.5"
-        Ctl("chkInsertAllBlocks_SkipStarBlocks").Checked = True
-        Ctl("chkInsertAllBlocks_InsertTextWithBlockNames").Checked = True
-        Ctl("chkInsertAllBlocks_InsertDynamicBlocksInAllTheirStates").Checked = True
-        Ctl("chkInsertAllBlocks_InsertDynStatesNames").Checked = True
+        m_oForm.txtInsertAllBlocks_OffsetBetweenBlocks.Text = "5"
+        m_oForm.txtInsertAllBlocks_OffsetBetweenBlocksAndBlocksNames.Text = "2"
+        m_oForm.txtInsertAllBlocks_OffsetBetweenDynamicBlocksStates.Text = "10"
+        m_oForm.txtInsertAllBlocks_Height_BlockName.Text = "1"
+        m_oForm.txtInsertAllBlocks_Height_BlockState.Text = "0.5"
+        For Each chk As CheckBox In {m_oForm.chkInsertAllBlocks_SkipStarBlocks, m_oForm.chkInsertAllBlocks_InsertTextWithBlockNames, m_oForm.chkInsertAllBlocks_InsertDynamicBlocksInAllTheirStates, m_oForm.chkInsertAllBlocks_InsertDynStatesNames}
+            chk.Checked = True
+        Next
 
-        Assert.True(oBatch.StartBatch_Insert_All_Blocks())
-        Assert.Equal("3 blocks inserted.|6 blocks inserted.", Statuses(oBatch))
+        Assert.Equal("3 blocks inserted.|6 blocks inserted.", Statuses(Start(m_oForm.tabInsertAllBlocks)))
         oDoc = m_oAcad.Documents.Open(m_sB, True)
         Dim lstTexts As New List(Of String)
         For Each oEnt As Object In oDoc.ModelSpace
@@ -247,30 +220,37 @@ Public Class BatchJobTests
 
     <Fact>
     Public Sub ListXData_ListsTheDataOfTheApplication()
-        Dim oBatch As clsBatch = NewBatch(m_sA, m_sB)
-        Ctl("txtListXData_ApplicationName").Text = "MYAPP"
+        m_oForm.txtListXData_ApplicationName.Text = "MYAPP"
 
-        Assert.True(oBatch.StartBatch_List_XData())
-        Assert.Equal("Read OK.|Read OK.", Statuses(oBatch))
-        Assert.Equal(4, Results.Rows.Count)
-        Dim drData As DataRow = Results.Select("[Path and File Name] = '" & m_sB & "' AND [Data Type] = '1000'").Single
+        Dim dtResults As DataTable = Start(m_oForm.tabListXData)
+        Assert.Equal(4, dtResults.Rows.Count)
+        Dim drData As DataRow = dtResults.Select("[Path and File Name] = '" & m_sB & "' AND [Data Type] = '1000'").Single
         Assert.Equal("AcDbLine|B", Cells(drData, "Object Name", "Data Value"))
     End Sub
 
     <Fact>
     Public Sub ImportPageSetup_CopiesTheChosenSetupsFromTheActiveDrawing()
-        Dim sSource As String = MakeDrawing("Source")
-        m_oAcad.Documents.Open(sSource, True)
-        Dim dgvSetups As New DataGridView
-        dgvSetups.Columns.Add("Page Setup Name", "Page Setup Name")
-        dgvSetups.Rows.Add("Source Setup")
-        dgvSetups.Rows(0).Selected = True
-        Dim oBatch As clsBatch = NewBatch(m_sA, m_sB)
+        m_oAcad.Documents.Open(MakeDrawing("Source"), True)
+        m_oForm.tabJobs.SelectedTab = m_oForm.tabImportPageSetups
+        m_oForm.btnReadPageSetups.PerformClick()
+        m_oForm.dgvPageSetups.ClearSelection()
+        m_oForm.dgvPageSetups.Rows.Cast(Of DataGridViewRow).Single(Function(r) r.Cells(0).Value = "Source Setup").Selected = True
 
-        Assert.True(oBatch.StartBatch_Import_Page_Setup(dgvSetups))
-        Assert.Equal("Processed OK.|Processed OK.", Statuses(oBatch))
+        Assert.Equal("Processed OK.|Processed OK.", Statuses(Start(m_oForm.tabImportPageSetups)))
         Dim oDoc As Object = m_oAcad.Documents.Open(m_sA, True)
         Assert.Equal(A3, oDoc.PlotConfigurations.Item("Source Setup").CanonicalMediaName)
+    End Sub
+
+    <Fact>
+    Public Sub AllOpenDrawings_RunsTheJobOnEachDrawingOpenInAutoCAD()
+        CloseAll(False)
+        m_oAcad.Documents.Open(m_sA, False)
+        m_oAcad.Documents.Open(m_sB, False)
+        m_oForm.tabFileSelection.SelectedTab = m_oForm.tabAllOpenDrawings
+        m_oForm.txtListXData_ApplicationName.Text = "MYAPP"
+
+        Dim dtResults As DataTable = Start(m_oForm.tabListXData)
+        Assert.Equal({m_sA, m_sB}, dtResults.Rows.Cast(Of DataRow).Select(Function(dr) dr("Path and File Name").ToString).Distinct)
     End Sub
 
 #End Region
@@ -281,19 +261,22 @@ Public Class BatchJobTests
     Public Sub Errors_AreReportedInTheRowsAndTheExitCaptionStopsTheRun()
         Dim sNotADrawing As String = Path.Combine(m_sFolder, "Text.dwg")
         File.WriteAllText(sNotADrawing, "not a drawing")
-        Dim oBatch As clsBatch = NewBatch(Path.Combine(m_sFolder, "Missing.dwg"), sNotADrawing, m_sA)
-        Ctl("chkPurgeAll").Checked = True
+        m_oForm.lstFiles.Items.Clear()
+        m_oForm.lstFiles.Items.AddRange({Path.Combine(m_sFolder, "Missing.dwg"), sNotADrawing, m_sA})
+        m_oForm.chkPurgeAll.Checked = True
 
-        Assert.True(oBatch.StartBatch_Purge_And_Audit())
-        Assert.Equal("File not found.|Cannot open file.|Processed OK.", Statuses(oBatch))
+        Assert.Equal("File not found.|Cannot open file.|Processed OK.", Statuses(Start(m_oForm.tabPurgeAndAudit)))
 
+        ' A running job's caption: Start does nothing, and the job's loop stops at the first drawing.
+        Dim oBatch As clsBatch = NewBatch(m_sA, m_sB)
         Assert.True(oBatch.OpenDWG(m_sB, True))
         Assert.Equal("The selected Plot Style does not match the type of drawing! (acad.stb)", oBatch.SetPlotStyleTable("", "acad.stb"))
-
-        Ctl("btnExit").Text = "Exit"
-        oBatch = NewBatch(m_sA, m_sB)
+        m_oForm.btnExit.Text = "Stop"
+        m_oForm.btnStart.PerformClick()
+        Assert.Equal(3, Results.Rows.Count)
+        m_oForm.btnExit.Text = "Exit"
         Assert.True(oBatch.StartBatch_List_XData())
-        Assert.Equal("Pending.|Pending.", Statuses(oBatch))
+        Assert.Equal("Pending.|Pending.", Statuses(oBatch.dtFiles))
         Assert.Equal(0, Results.Rows.Count)
     End Sub
 
@@ -331,16 +314,28 @@ Public Class BatchJobTests
         Return New clsBatch(m_oForm) With {.dtFiles = dtFiles}
     End Function
 
-    Private Function Ctl(ByVal sName As String) As Object
-        Return m_oForm.Controls.Find(sName, True)(0)
+    ''' <summary>
+    ''' Picks the job's tab and clicks Start, as a user does; returns the table the results grid shows.
+    ''' </summary>
+    Private Function Start(ByVal tabJob As TabPage) As DataTable
+        m_oForm.tabJobs.SelectedTab = tabJob
+        Assert.Equal("Exit", m_oForm.btnExit.Text)
+        m_oForm.btnStart.PerformClick()
+        Return Results()
     End Function
 
     Private Function Results() As DataTable
-        Return Ctl("UserDGV1_BatchResults").Controls.Find("DataGridView1", True)(0).DataSource
+        Return m_oForm.UserDGV1_BatchResults.DataGridView1.DataSource
     End Function
 
-    Private Shared Function Statuses(ByVal oBatch As clsBatch) As String
-        Return String.Join("|", oBatch.dtFiles.Rows.Cast(Of DataRow).Select(Function(dr) dr("Status").ToString))
+    Private Shared Function Statuses(ByVal dtFiles As DataTable) As String
+        Return String.Join("|", dtFiles.Rows.Cast(Of DataRow).Select(Function(dr) dr("Status").ToString))
+    End Function
+
+    Private Function ZipEntries(ByVal sZip As String) As String()
+        Using oZip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(Path.Combine(m_sFolder, sZip))
+            Return oZip.EntryFileNames.OrderBy(Function(s) s).ToArray
+        End Using
     End Function
 
     Private Shared Function Cells(ByVal dr As DataRow, ByVal ParamArray sColumns() As String) As String
@@ -356,25 +351,18 @@ Public Class BatchJobTests
         Return String.Join(",", lstNames)
     End Function
 
+    ''' <summary>
+    ''' Closes every drawing; with bSave, those that have a file are saved (not the blank one the
+    ''' window adds to AutoCAD when none is open).
+    ''' </summary>
     Private Sub CloseAll(ByVal bSave As Boolean)
         For Each oDoc As Object In m_oAcad.Documents
-            oDoc.Close(bSave)
+            oDoc.Close(bSave AndAlso oDoc.FullName <> "")
         Next
     End Sub
 
     Private Shared Function Pt(ByVal dX As Double, ByVal dY As Double) As Double()
         Return New Double() {dX, dY, 0}
-    End Function
-
-    ''' <summary>
-    ''' A file of the project, found from the test's folder upwards.
-    ''' </summary>
-    Private Shared Function SourceFile(ByVal sRelative As String) As String
-        Dim oFolder As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until File.Exists(Path.Combine(oFolder.FullName, sRelative))
-            oFolder = oFolder.Parent
-        Loop
-        Return Path.Combine(oFolder.FullName, sRelative)
     End Function
 
 #End Region

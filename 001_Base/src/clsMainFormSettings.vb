@@ -83,7 +83,8 @@ Public Class clsMainFormSettings
                 ' checked, so on first load the last one in each container stays checked.
                 CType(oChildCtrl, RadioButton).Checked = CBool(GetSetting(My.Application.Info.AssemblyName, "LastSettings", oChildCtrl.Name, "True"))
             ElseIf oChildCtrl.GetType Is GetType(TextBox) Then
-                oChildCtrl.Text = CStr(GetSetting(My.Application.Info.AssemblyName, "LastSettings", oChildCtrl.Name, ""))
+                ' A missing value keeps the text the form was designed with.
+                oChildCtrl.Text = CStr(GetSetting(My.Application.Info.AssemblyName, "LastSettings", oChildCtrl.Name, oChildCtrl.Text))
             End If
         Next
     End Sub
