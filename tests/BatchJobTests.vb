@@ -267,10 +267,11 @@ Public Class BatchJobTests
 
         Assert.Equal("File not found.|Cannot open file.|Processed OK.", Statuses(Start(m_oForm.tabPurgeAndAudit)))
 
-        ' A running job's caption: Start does nothing, and the job's loop stops at the first drawing.
         Dim oBatch As clsBatch = NewBatch(m_sA, m_sB)
         Assert.True(oBatch.OpenDWG(m_sB, True))
         Assert.Equal("The selected Plot Style does not match the type of drawing! (acad.stb)", oBatch.SetPlotStyleTable("", "acad.stb"))
+
+        ' While a job runs ("Stop"), Start does nothing; once the caption reads "Exit", a job's loop stops.
         m_oForm.btnExit.Text = "Stop"
         m_oForm.btnStart.PerformClick()
         Assert.Equal(3, Results.Rows.Count)
