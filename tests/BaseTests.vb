@@ -32,10 +32,10 @@ End Class
 Public Class DataAccessOdbcTests
 
     Private ReadOnly m_oCustomers As CustomerData
+    Private ReadOnly m_sDb As String = Path.Combine(Path.GetTempPath(), "base_" & Guid.NewGuid.ToString("N") & ".db")
 
     Public Sub New()
-        Dim sDb As String = Path.Combine(Path.GetTempPath(), "base_" & Guid.NewGuid.ToString("N") & ".db")
-        m_oCustomers = New CustomerData("Driver=SQLite3;Database=" & sDb)
+        m_oCustomers = New CustomerData("Driver=SQLite3;Database=" & m_sDb)
         m_oCustomers.ExecuteNonQuery("CREATE TABLE Customer (ID INTEGER PRIMARY KEY, Name VARCHAR(50))")
         m_oCustomers.ExecuteNonQuery("INSERT INTO Customer (ID, Name) VALUES (1, 'Ann')")
     End Sub
@@ -53,13 +53,41 @@ Public Class DataAccessOdbcTests
         Assert.Equal(-1, m_oCustomers.SaveDataSet(ds))
         Assert.Contains("Customer name is a required field", m_oCustomers.BusinessRuleObject.BrokenRules.Cast(Of String))
         Assert.Equal("Bob", m_oCustomers.GetCustomers().Tables(0).Rows(0)("Name"))
+
+        ' Every row is checked, a new one after the first too, and a deleted row is skipped.
+        ds = m_oCustomers.GetCustomers()
+        ds.Tables(0).Rows.Add(2, "")
+        Assert.Equal(-1, m_oCustomers.SaveDataSet(ds))
+        ds.Tables(0).Rows(1)("Name") = "Cy"
+        ds.Tables(0).Rows(0).Delete()
+        Assert.Equal(2, m_oCustomers.SaveDataSet(ds))
+        Assert.Equal("Cy", m_oCustomers.GetCustomers().Tables(0).Rows.Cast(Of DataRow).Single()("Name"))
+        Assert.Equal(0, OpenHandles())
     End Sub
+
+    <Runtime.InteropServices.DllImport("libc")>
+    Private Shared Function readlink(ByVal sPath As String, ByVal bBuffer() As Byte, ByVal iSize As IntPtr) As IntPtr
+    End Function
+
+    ''' <summary>
+    ''' How many of this process's open files are the database: each connection left open holds one.
+    ''' </summary>
+    Private Function OpenHandles() As Integer
+        Dim bBuffer(4095) As Byte
+        Return Directory.GetFiles("/proc/self/fd").Count(Function(s) System.Text.Encoding.UTF8.GetString(bBuffer, 0, Math.Max(0, readlink(s, bBuffer, New IntPtr(bBuffer.Length)).ToInt32)) = m_sDb)
+    End Function
 
     <Fact>
     Public Sub ExecutesWithParametersAndCountsWithScalar()
         Assert.Equal(1, m_oCustomers.ExecuteNonQuery("INSERT INTO Customer (ID, Name) VALUES (?, ?)", {"ID", "Name"}, {OleDbType.Integer, OleDbType.VarChar}, {"2", "O'Neil"}))
         Assert.Equal(2L, m_oCustomers.ExecuteScalar("SELECT COUNT(*) FROM Customer"))
         Assert.Equal(1L, m_oCustomers.ExecuteScalar("SELECT COUNT(*) FROM Customer WHERE Name = 'O''Neil'"))
+        Assert.Equal(0, OpenHandles())
+
+        ' A failed scalar query gives 0 and its error goes to the log.
+        Dim sTable As String = "Missing_" & Guid.NewGuid.ToString("N")
+        Assert.Equal(0L, m_oCustomers.ExecuteScalar("SELECT COUNT(*) FROM " & sTable))
+        Assert.Contains(sTable, File.ReadAllText(clsLogToFile.Get_LogPathAndFileName()))
     End Sub
 
     <Fact>
@@ -94,6 +122,12 @@ Public Class LogAndSettingsTests
 
     <Fact>
     Public Sub FormSettingsAndTablesComeBack()
+        ' With nothing stored yet, a form keeps the location and size it was made with.
+        Dim frmNew As New Form With {.Name = "frmFirstLoadTest", .Location = New Point(30, 40), .Size = New Size(500, 400)}
+        Dim oNewSettings As New clsMainFormSettings
+        oNewSettings.LoadFormSettings(frmNew)
+        Assert.Equal(New Rectangle(30, 40, 500, 400), frmNew.Bounds)
+
         Dim frm As New Form With {.Name = "frmSettingsTest"}
         Dim chk As New CheckBox With {.Name = "chkSettingsTest", .Checked = False}
         Dim txt As New TextBox With {.Name = "txtSettingsTest", .Text = "kept text"}
@@ -138,6 +172,9 @@ Public Class UtilTests
         Dim pnl As Control = New Panel With {.Width = 40, .Height = 20}
         clsGradients.PaintControl(pnl, Color.White, Color.Blue)
         Assert.Equal(New Size(40, 20), pnl.BackgroundImage.Size)
+        Dim pnlCollapsed As Control = New Panel With {.Width = 0, .Height = 0}
+        clsGradients.PaintControl(pnlCollapsed, Color.White, Color.Blue)
+        Assert.Equal(New Size(1, 1), pnlCollapsed.BackgroundImage.Size)
     End Sub
 
     <Fact>
@@ -151,6 +188,14 @@ Public Class UtilTests
         Assert.Equal("2024-03-05 14:07:09", clsUtil.Date_yyyy_MM_dd_HH_m_ss(dDate))
         Assert.Equal("05-03-24", clsUtil.Date_dd_MM_yy(dDate))
         Assert.Equal("03052024", clsUtil.DateMMddyyyy(dDate))
+        Dim oCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Equal("03/05/2024", clsUtil.Date_dd__MM__yyyy(dDate))
+            Assert.Equal("03052024", clsUtil.DateMMddyyyy(dDate))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = oCulture
+        End Try
 
         Assert.Equal({"a", "b"}, clsUtil.RemoveEmptyStringInArray({"a", " ", "b"}))
         Assert.Equal({"a", "b"}, clsUtil.DistinctStringInArray({"a", "b", "a"}))

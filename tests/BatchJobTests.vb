@@ -54,6 +54,22 @@ Public Class BatchJobTests
         Assert.StartsWith("Drawing=" & m_sA & ";Layout=Model;Copies=1;ConfigName=DWG To PDF.pc3;CanonicalMediaName=" & A3, sLog(0))
         Assert.Contains("PlotRotation=0;PlotType=1", sLog(1))
         Assert.Contains("Drawing=" & m_sB, sLog(1))
+
+        ' With the paper size saved in the drawing, the layout keeps its own paper and is plotted.
+        Dim oBatch As clsBatch = NewBatch(m_sA)
+        oBatch.sPrinterName = "DWG To PDF.pc3"
+        oBatch.sPaperName = A3
+        oBatch.iNumberCopies = 1
+        oBatch.m_cntrPrintSheetOptions = m_oForm.grpPrintSheetOptions.Controls
+        oBatch.bUseSizeSavedInDoc = True
+        m_oForm.btnExit.Text = "Stop"
+        oBatch.StartBatchPrint()
+        m_oForm.btnExit.Text = "Exit"
+        Assert.Equal("Printed OK.", Statuses(oBatch.dtFiles))
+        sLog = File.ReadAllLines(Path.Combine(m_sFolder, "AcadPlot.log"))
+        Assert.Equal(3, sLog.Length)
+        Assert.StartsWith("Drawing=" & m_sA & ";Layout=Model;Copies=1;ConfigName=DWG To PDF.pc3;", sLog(2))
+        Assert.DoesNotContain(A3, sLog(2))
     End Sub
 
     <Fact>
@@ -66,6 +82,11 @@ Public Class BatchJobTests
         Assert.Equal("Exported OK.|Exported OK.", Statuses(Start(m_oForm.tabExport)))
         Assert.Contains("AcDbBlockReference", File.ReadAllText(Path.Combine(m_sFolder, "A.dxf")))
         Assert.True(File.Exists(Path.Combine(m_sFolder, "B.dxf")))
+
+        ' A plot to file that fails (the folder named is a file) is reported in the row.
+        m_oForm.cboPlotDevice.Text = "DWG To PDF.pc3"
+        m_oForm.txtExportFolder.Text = Path.Combine(m_sFolder, "A.dxf")
+        Assert.Equal("Error Exporting.|Error Exporting.", Statuses(Start(m_oForm.tabExport)))
     End Sub
 
     <Fact>
@@ -144,7 +165,7 @@ Public Class BatchJobTests
         Dim dtResults As DataTable = Start(m_oForm.tabRenameBlockDefinitions)
         Assert.Equal(2, dtResults.Select("[Old block definition name] = 'BLK_A' AND [New block definition name] = 'BLK_RENAMED' AND [Status] = 'Renamed.'").Length)
         Assert.Equal(2, dtResults.Rows.Count)
-        CloseAll(True)
+        CloseAll(False)
         Dim oDoc As Object = m_oAcad.Documents.Open(m_sA, True)
         Assert.Equal("BLK_EMPTY,BLK_RENAMED,BLK_UNUSED", BlockNames(oDoc))
         Assert.Equal("BLK_RENAMED", oDoc.PaperSpace.Item(0).Name)
@@ -173,7 +194,7 @@ Public Class BatchJobTests
         Dim dtResults As DataTable = Start(m_oForm.tabReplaceBlocks)
         Assert.Equal(4, dtResults.Select("[Status] = 'Replaced by BLK_A_NEW.'").Length)
         Assert.Equal(6, dtResults.Select("[Status] = 'Definition deleted.'").Length)
-        CloseAll(True)
+        CloseAll(False)
         Dim oDoc As Object = m_oAcad.Documents.Open(m_sB, True)
         Assert.Equal("BLK_A_NEW,BLK_EMPTY_NEW,BLK_UNUSED_NEW", BlockNames(oDoc))
         Assert.Equal(3, oDoc.Blocks.Item("BLK_A_NEW").Count)
@@ -184,7 +205,7 @@ Public Class BatchJobTests
     <Fact>
     Public Sub ArrangeBlocks_LaysTheReferencesOutInOrder()
         Assert.Equal("2 blocks found.|2 blocks found.", Statuses(Start(m_oForm.tabArrangeBlocks)))
-        CloseAll(True)
+        CloseAll(False)
         Dim oDoc As Object = m_oAcad.Documents.Open(m_sA, True)
         Dim oBlockA As Object = oDoc.ModelSpace.Item(0).InsertionPoint
         Dim oBlockEmpty As Object = oDoc.ModelSpace.Item(1).InsertionPoint
@@ -309,8 +330,10 @@ Public Class BatchJobTests
     Private Function NewBatch(ByVal ParamArray sPaths() As String) As clsBatch
         Dim dtFiles As New DataTable
         dtFiles.Columns.Add("Path and File Name", GetType(String))
+        dtFiles.Columns.Add("Status", GetType(String))
+        dtFiles.Columns.Add("Date", GetType(Date))
         For Each sPath As String In sPaths
-            dtFiles.Rows.Add(sPath)
+            dtFiles.Rows.Add(sPath, "Pending.")
         Next
         Return New clsBatch(m_oForm) With {.dtFiles = dtFiles}
     End Function

@@ -69,6 +69,45 @@ Public Class ExcelAndMailTests
     End Sub
 
     <Fact>
+    Public Sub WriteDataTableToXLS_COM_FormatsTheColumnsOfEverySheetAsText()
+        Dim dt As DataTable = Parts()
+        For i As Integer = 1 To 65000
+            dt.Rows.Add("Part" & i, "0" & i)
+        Next
+        Dim sFile As String = Path.Combine(m_sFolder, "many.xls")
+        clsDataTable_To_XLS.WriteDataTableToXLS_COM(dt, Nothing, sFile)
+        ' The stand-in saves each sheet's column formats under its "Sheet" line.
+        Dim sLines() As String = File.ReadAllLines(sFile)
+        Assert.Equal(4, sLines.Count(Function(s) s.StartsWith("Column" & vbTab) And s.EndsWith(vbTab & "%40")))
+    End Sub
+
+    <Fact>
+    Public Sub WriteDataTableToXLS_COM_HandsExcelBackWhenATitleIsNoColumn()
+        Assert.Throws(Of ArgumentException)(Sub() clsDataTable_To_XLS.WriteDataTableToXLS_COM(Parts(), {"Price"}, Path.Combine(m_sFolder, "price.xls")))
+        Dim oExcel As Object = CreateObject("Excel.Application")
+        Assert.True(oExcel.Visible)
+        Assert.True(oExcel.Interactive)
+    End Sub
+
+    <Fact>
+    Public Sub WriteDataTableToXLS_COM_LeavesTheUsersOwnExcelOpen()
+        ' A process named excel stands for the Excel the user already runs, with a workbook open.
+        Dim sProgram As String = Path.Combine(m_sFolder, "excel")
+        File.Copy("/bin/sleep", sProgram)
+        Using oUsersExcel As Process = Process.Start(sProgram, "60")
+            Try
+                Dim oExcel As Object = CreateObject("Excel.Application")
+                Dim oUsersBook As Object = oExcel.Workbooks.Add()
+                clsDataTable_To_XLS.WriteDataTableToXLS_COM(Parts(), Nothing, Path.Combine(m_sFolder, "parts.xls"))
+                Assert.Contains(oUsersBook, Enumerable.Range(1, oExcel.Workbooks.Count).Select(Function(i) oExcel.Workbooks(i)))
+                Assert.True(oExcel.Visible)
+            Finally
+                oUsersExcel.Kill()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ConnectToExcel_ReadColumnReadsASavedWorkbook()
         Dim sFile As String = Path.Combine(m_sFolder, "names.xls")
         Dim oExcel As New clsExcel

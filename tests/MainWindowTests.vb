@@ -81,12 +81,14 @@ Public Class MainWindowTests
             dt.Rows.Add("A.dwg", "Read OK.")
             dt.Rows.Add("B.dwg", "File not found.")
             oForm.UserDGV1_BatchResults.DataGridView1.DataSource = dt
+            ' The cells are found under their column's header text, which may differ from its name.
+            oForm.UserDGV1_BatchResults.DataGridView1.Columns("Status").HeaderText = "Result"
             Using oCloser As New MessageBoxCloser
                 oForm.UserDGV1_BatchResults.btnExportToExcel.PerformClick()
                 Assert.Equal(1, oCloser.iClosed)
             End Using
             Dim oSheet As Object = CreateObject("Excel.Application").ActiveWorkbook.Sheets("1")
-            Assert.Equal("Status", oSheet.Cells(1, 2).Value)
+            Assert.Equal("Result", oSheet.Cells(1, 2).Value)
             Assert.True(oSheet.Cells(1, 2).Font.Bold)
             Assert.Equal("File not found.", oSheet.Cells(3, 2).Value)
             Assert.Equal("Exit", oForm.btnExit.Text)

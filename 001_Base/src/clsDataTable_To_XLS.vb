@@ -66,109 +66,122 @@ Public Class clsDataTable_To_XLS
         ' Excel stays hidden while it is filled and is shown again below only if it is left open.
         objExcel.ExcelApp.Visible = False
 
-        'Figure out how many pages the data must be split into.  Only 65,000 rows can be on each sheet
-        iPage = Int(dt.Rows.Count / 65000) + 1
+        Try
+            'Figure out how many pages the data must be split into.  Only 65,000 rows can be on each sheet
+            ' The heading takes one of them, so a sheet holds 64,999 data rows.
+            iPage = Int((dt.Rows.Count - 1) / 64999) + 1
 
-        ' For a non-negative row count the formula gives at least 1. For example, 0 rows gives 1
-        ' sheet and 100,000 rows gives 2 sheets.
-        If iPage < 1 Then
+            ' 0 rows gives 0 and is raised to 1 sheet. For example, 64,999 rows give 1 sheet and
+            ' 100,000 rows give 2 sheets.
+            If iPage < 1 Then
+                iPage = 1
+            End If
+
+            'Use headings from datatable columns if there are no titles for the XLS columns
+            If sColumnTitles Is Nothing Then
+                ' Sheets are added from the highest number down to 1. The loop leaves iPage at 0,
+                ' which is why it is reset before the rows are written.
+                For iPage = iPage To 1 Step -1
+                    Call objExcel.AddSheet(iPage, True)
+                    ' The titles are rebuilt from the column names on every pass. Each pass ends with
+                    ' one entry per column.
+                    ReDim Preserve sColumnTitles(0)
+                    y = 0
+                    For Each dtCol In dt.Columns
+                        y += 1
+                        ' Sheets are looked up with their page number as the name.
+                        objExcel.MyWorkBook.Sheets(iPage.ToString).Cells(1, y) = dtCol.ToString
+                        objExcel.MyWorkBook.Sheets(iPage.ToString).Cells(1, y).Font.Bold = True
+                        objExcel.ColorInterior(1, y.ToString, 15)
+                        If y > 1 Then
+                            ReDim Preserve sColumnTitles(UBound(sColumnTitles) + 1)
+                        End If
+                        sColumnTitles(UBound(sColumnTitles)) = dtCol.ToString
+                    Next
+                Next
+            Else
+                For iPage = iPage To 1 Step -1
+                    objExcel.AddSheet(iPage, True)
+                    For x = 0 To UBound(sColumnTitles)
+                        objExcel.MyWorkBook.Sheets(iPage.ToString).Cells(1, x + 1) = sColumnTitles(x)
+                        objExcel.MyWorkBook.Sheets(iPage.ToString).Cells(1, x + 1).Font.Bold = True
+                        objExcel.ColorInterior(1, (x + 1).ToString, 15)
+                    Next
+                Next
+            End If
+            ' Row 1 holds the headings, so data starts at row 2.
+            iRowCounter = 1
             iPage = 1
-        End If
+            iRowTotalCount = 1
+            objCurrentSheet = objExcel.MyWorkBook.Sheets(iPage.ToString)
 
-        'Use headings from datatable columns if there are no titles for the XLS columns
-        If sColumnTitles Is Nothing Then
-            ' Sheets are added from the highest number down to 1. The loop leaves iPage at 0,
-            ' which is why it is reset before the rows are written.
-            For iPage = iPage To 1 Step -1
-                Call objExcel.AddSheet(iPage, True)
-                ' The titles are rebuilt from the column names on every pass. Each pass ends with
-                ' one entry per column.
-                ReDim Preserve sColumnTitles(0)
-                y = 0
-                For Each dtCol In dt.Columns
-                    y += 1
-                    ' Sheets are looked up with their page number as the name.
-                    objExcel.MyWorkBook.Sheets(iPage.ToString).Cells(1, y) = dtCol.ToString
-                    objExcel.MyWorkBook.Sheets(iPage.ToString).Cells(1, y).Font.Bold = True
-                    objExcel.ColorInterior(1, y.ToString, 15)
-                    If y > 1 Then
-                        ReDim Preserve sColumnTitles(UBound(sColumnTitles) + 1)
-                    End If
-                    sColumnTitles(UBound(sColumnTitles)) = dtCol.ToString
-                Next
-            Next
-        Else
-            For iPage = iPage To 1 Step -1
-                objExcel.AddSheet(iPage, True)
-                For x = 0 To UBound(sColumnTitles)
-                    objExcel.MyWorkBook.Sheets(iPage.ToString).Cells(1, x + 1) = sColumnTitles(x)
-                    objExcel.MyWorkBook.Sheets(iPage.ToString).Cells(1, x + 1).Font.Bold = True
-                    objExcel.ColorInterior(1, (x + 1).ToString, 15)
-                Next
-            Next
-        End If
-        ' Row 1 holds the headings, so data starts at row 2.
-        iRowCounter = 1
-        iPage = 1
-        iRowTotalCount = 1
-        objCurrentSheet = objExcel.MyWorkBook.Sheets(iPage.ToString)
-
-        'Format all columns as text
-        For x = 0 To UBound(sColumnTitles)
-            ' The text format is set before any value is written so numeric strings stay as text.
-            objCurrentSheet.Columns(objExcel.ColumnLetter(x + 1) & ":" & objExcel.ColumnLetter(x + 1)).NumberFormat = "@"
-        Next
-
-
-        For Each dtRow In dt.Rows
-            ' The counter starts at 1 for the heading and is bumped before each write, so a sheet
-            ' takes rows 2 to 65000, which is 64,999 data rows, before moving on.
-            If iRowCounter Mod 65000 = 0 Then
-                iRowCounter = 1
-                iPage += 1
-                objCurrentSheet = objExcel.MyWorkBook.Sheets(iPage.ToString)
-            End If
-            iRowTotalCount += 1
-            iRowCounter = iRowCounter + 1
-            ' Runs once per row so the form can repaint progress during long exports.
-            Application.DoEvents()
-            ' iRowTotalCount starts at 1, so subtracting 1 gives the 1-based number of the row
-            ' being written.
-            RaiseEvent DataTableToXLSEvent("Row: " & (iRowTotalCount - 1).ToString & " of " & dt.Rows.Count.ToString)
+            'Format all columns as text
             For x = 0 To UBound(sColumnTitles)
-                ' Cells are filled by looking each title up as a DataTable column name, so custom
-                ' titles must match the column names exactly or the row indexer throws.
-                objCurrentSheet.Cells(iRowCounter, x + 1).Value = dtRow(sColumnTitles(x)).ToString
+                ' The text format is set before any value is written so numeric strings stay as text.
+                objCurrentSheet.Columns(objExcel.ColumnLetter(x + 1) & ":" & objExcel.ColumnLetter(x + 1)).NumberFormat = "@"
             Next
 
-        Next
 
-        'Autosize every column 
-        With objCurrentSheet
-            .Range(.Cells(1, 1), .Cells(1, UBound(sColumnTitles) + 1)).EntireColumn.AutoFit()
-        End With
+            For Each dtRow In dt.Rows
+                ' The counter starts at 1 for the heading and is bumped before each write, so a sheet
+                ' takes rows 2 to 65000, which is 64,999 data rows, before moving on.
+                If iRowCounter Mod 65000 = 0 Then
+                    iRowCounter = 1
+                    iPage += 1
+                    objCurrentSheet = objExcel.MyWorkBook.Sheets(iPage.ToString)
+                    For x = 0 To UBound(sColumnTitles)
+                        objCurrentSheet.Columns(objExcel.ColumnLetter(x + 1) & ":" & objExcel.ColumnLetter(x + 1)).NumberFormat = "@"
+                    Next
+                End If
+                iRowTotalCount += 1
+                iRowCounter = iRowCounter + 1
+                ' Runs once per row so the form can repaint progress during long exports.
+                Application.DoEvents()
+                ' iRowTotalCount starts at 1, so subtracting 1 gives the 1-based number of the row
+                ' being written.
+                RaiseEvent DataTableToXLSEvent("Row: " & (iRowTotalCount - 1).ToString & " of " & dt.Rows.Count.ToString)
+                For x = 0 To UBound(sColumnTitles)
+                    ' Cells are filled by looking each title up as a DataTable column name, so custom
+                    ' titles must match the column names exactly or the row indexer throws.
+                    objCurrentSheet.Cells(iRowCounter, x + 1).Value = dtRow(sColumnTitles(x)).ToString
+                Next
 
-        'Save as necessary
-        If sFilePathAndName <> "" Then
-            ' Alerts are off while saving so an overwrite prompt cannot block the save. They are
-            ' restored straight after.
-            objExcel.DisplayAlerts = False
-            objExcel.SaveAs(sFilePathAndName)
-            objExcel.DisplayAlerts = True
-            If bCloseWorkbook Then
-                objExcel.CloseWorkbook(True)
+            Next
+
+            'Autosize every column 
+            With objCurrentSheet
+                .Range(.Cells(1, 1), .Cells(1, UBound(sColumnTitles) + 1)).EntireColumn.AutoFit()
+            End With
+
+            'Save as necessary
+            If sFilePathAndName <> "" Then
+                ' Alerts are off while saving so an overwrite prompt cannot block the save. They are
+                ' restored straight after.
+                objExcel.DisplayAlerts = False
+                objExcel.SaveAs(sFilePathAndName)
+                objExcel.DisplayAlerts = True
+                If bCloseWorkbook Then
+                    objExcel.CloseWorkbook(True)
+                End If
+                ' An Excel that was already running is the user's own, so it is handed back, not closed.
+                If iProcessCount > 0 Then bCloseExcel = False
+                If bCloseExcel Then
+                    objExcel.EnsureProcessKilled(IntPtr.Zero, objExcel.ExcelApp.caption)
+                End If
             End If
-            If bCloseExcel Then
-                objExcel.EnsureProcessKilled(IntPtr.Zero, objExcel.ExcelApp.caption)
+        Catch
+            ' A failed fill leaves Excel open and hands it back to the user as it stands.
+            bCloseExcel = False
+            Throw
+        Finally
+            ' Excel is handed back to the user whenever it is not being closed or nothing was saved.
+            If Not (bCloseExcel) Or sFilePathAndName = "" Then
+                objExcel.ExcelApp.Visible = True
+                objExcel.ExcelApp.Interactive = True
             End If
-        End If
-        ' Excel is handed back to the user whenever it is not being closed or nothing was saved.
-        If Not (bCloseExcel) Or sFilePathAndName = "" Then
-            objExcel.ExcelApp.Visible = True
-            objExcel.ExcelApp.Interactive = True
-        End If
-        objExcel.Dispose()
-        objExcel = Nothing
+            objExcel.Dispose()
+            objExcel = Nothing
+        End Try
 
         RaiseEvent DataTableToXLSEvent("Finished exporting to Excel.")
     End Sub

@@ -30,7 +30,7 @@ Public Class clsError
         If sMailClient = "Microsoft Outlook" Or _
             sMailClient = "Outlook Express" Then
 
-            sMsg = "Error description: " & ex.Message & vbCrLf
+            sMsg = sMsg & "Error description: " & ex.Message & vbCrLf
 
             sMsg = sMsg & vbCrLf & "Type: " & ex.GetType().ToString()
             sMsg = sMsg & vbCrLf & vbCrLf & "Please notify the IT department about this error."

@@ -22,7 +22,7 @@ Public Class clsGradients
         ' colour bands lie diagonally across the control.
         Dim brsBackground As LinearGradientBrush = New LinearGradientBrush( _
         New Point(0, 0), _
-        New Point(ctl.Width, ctl.Height), _
+        New Point(Math.Max(ctl.Width, 1), Math.Max(ctl.Height, 1)), _
         StartColor, _
         EndColor)
         ' TileFlipX mirrors the gradient past its end point instead of restarting it, so there is
@@ -54,10 +54,10 @@ Public Class clsGradients
         For Each page As TabPage In oTabControl.TabPages
             Dim brsBackground As LinearGradientBrush = _
                 New LinearGradientBrush(New Point(0, 0), _
-                New Point(page.Width, page.Height), StartColor, EndColor)
+                New Point(Math.Max(page.Width, 1), Math.Max(page.Height, 1)), StartColor, EndColor)
             brsBackground.WrapMode = WrapMode.TileFlipX
 
-            Dim bmpBackground As Bitmap = New Bitmap(page.Width, page.Height + 1)
+            Dim bmpBackground As Bitmap = New Bitmap(Math.Max(page.Width, 1), page.Height + 1)
 
             Dim g As Graphics = Graphics.FromImage(bmpBackground)
             g.FillRectangle(brsBackground, _
@@ -65,6 +65,8 @@ Public Class clsGradients
                 Math.Max(page.Width, 1), Math.Max(page.Height, 1)))
             page.BackgroundImage = bmpBackground
             page.BackgroundImageLayout = ImageLayout.Stretch
+            brsBackground.Dispose()
+            g.Dispose()
         Next
     End Sub  'PaintControl
 
@@ -74,12 +76,12 @@ Public Class clsGradients
     Public Shared Sub PaintControl(ByRef ctl As TabPage, ByRef StartColor As Color, ByRef EndColor As Color)
         Dim brsBackground As LinearGradientBrush = New LinearGradientBrush( _
             New Point(0, 0), _
-            New Point(ctl.Width, ctl.Height), _
+            New Point(Math.Max(ctl.Width, 1), Math.Max(ctl.Height, 1)), _
             StartColor, _
             EndColor)
         brsBackground.WrapMode = WrapMode.TileFlipX
 
-        Dim bmpBackground As Bitmap = New Bitmap(ctl.Width, ctl.Height + 1)
+        Dim bmpBackground As Bitmap = New Bitmap(Math.Max(ctl.Width, 1), ctl.Height + 1)
 
         Dim g As Graphics = Graphics.FromImage(bmpBackground)
         g.FillRectangle(brsBackground, _
@@ -87,6 +89,8 @@ Public Class clsGradients
             Math.Max(ctl.Width, 1), Math.Max(ctl.Height, 1)))
         ctl.BackgroundImage = bmpBackground
         ctl.BackgroundImageLayout = ImageLayout.Stretch
+        brsBackground.Dispose()
+        g.Dispose()
     End Sub  'PaintControl
 
     ''' <summary>
@@ -95,12 +99,12 @@ Public Class clsGradients
     Public Shared Sub PaintControl(ByRef ctl As Panel, ByRef StartColor As Color, ByRef EndColor As Color)
         Dim brsBackground As LinearGradientBrush = New LinearGradientBrush( _
             New Point(0, 0), _
-            New Point(ctl.Width, ctl.Height), _
+            New Point(Math.Max(ctl.Width, 1), Math.Max(ctl.Height, 1)), _
             StartColor, _
             EndColor)
         brsBackground.WrapMode = WrapMode.TileFlipX
 
-        Dim bmpBackground As Bitmap = New Bitmap(ctl.Width, ctl.Height + 1)
+        Dim bmpBackground As Bitmap = New Bitmap(Math.Max(ctl.Width, 1), ctl.Height + 1)
 
         Dim g As Graphics = Graphics.FromImage(bmpBackground)
         g.FillRectangle(brsBackground, _
@@ -108,6 +112,8 @@ Public Class clsGradients
             Math.Max(ctl.Width, 1), Math.Max(ctl.Height, 1)))
         ctl.BackgroundImage = bmpBackground
         ctl.BackgroundImageLayout = ImageLayout.Stretch
+        brsBackground.Dispose()
+        g.Dispose()
     End Sub  'PaintControl
 
 End Class

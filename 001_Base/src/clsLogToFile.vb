@@ -13,6 +13,7 @@ Public Module clsLogToFile 'Write to log file b/c cannot write to System Log (to
     ''' </summary>
     Public Function WriteToErrorLog(Optional ByVal iTitle As Title = Title.Exception, _
                                     Optional ByVal sMsg As String = "", Optional ByVal stkTrace As String = "") As Boolean
+        Dim fsHandle As System.IO.FileStream = Nothing
         Try
             'open/create a new log file for writing (appends each new record)
             Dim sPathName As String = Get_LogPathAndFileName()
@@ -27,7 +28,7 @@ Public Module clsLogToFile 'Write to log file b/c cannot write to System Log (to
             newFile.Close()
             ' Append mode puts each entry after the ones already in the file, so the log only
             ' grows.
-            Dim fsHandle As New System.IO.FileStream(sPathName, System.IO.FileMode.Append, System.IO.FileAccess.Write)
+            fsHandle = New System.IO.FileStream(sPathName, System.IO.FileMode.Append, System.IO.FileAccess.Write)
             Dim srHandle As New System.IO.StreamWriter(fsHandle) 'this code will hold the file open - will only close when log is closed
 
             ' "u" is the sortable yyyy-MM-dd HH:mm:ssZ pattern.
@@ -39,7 +40,7 @@ Public Module clsLogToFile 'Write to log file b/c cannot write to System Log (to
                     srHandle.Write("Log Type: Start Program" & vbNewLine)
                     srHandle.Write("User Name: " & clsUtil.GetUserName() & vbNewLine)
                     srHandle.Write("Machine Name: " & clsUtil.GetMachineName() & vbNewLine)
-                    srHandle.Write("OS Name: " & My.Computer.Info.OSFullName & ". OS Version: " & My.Computer.Info.OSVersion & ". " & Environment.OSVersion.ServicePack & ". OS Platform: " & Environment.OSVersion.Platform.ToString & "-bit" & vbNewLine)
+                    srHandle.Write("OS Name: " & My.Computer.Info.OSFullName & ". OS Version: " & My.Computer.Info.OSVersion & ". " & Environment.OSVersion.ServicePack & ". OS Platform: " & If(Environment.Is64BitOperatingSystem, "64", "32") & "-bit" & vbNewLine)
                     srHandle.Write("Physical Memory: " & FormatBytes(CLng(My.Computer.Info.AvailablePhysicalMemory)) & " / " & FormatBytes(CLng(My.Computer.Info.TotalPhysicalMemory)) & " (Free / Total). " & _
                                    "Virtual Memory:    " & FormatBytes(CLng(My.Computer.Info.AvailableVirtualMemory)) & " / " & FormatBytes(CLng(My.Computer.Info.TotalVirtualMemory)) & " (Free / Total)" & vbNewLine)
                     ' An empty message is left out rather than written as a blank "Message:" line.
@@ -96,7 +97,8 @@ Public Module clsLogToFile 'Write to log file b/c cannot write to System Log (to
             Return True
 
         Catch ex As Exception
-
+            ' A failed entry still releases the file, so later entries can open it.
+            If fsHandle IsNot Nothing Then fsHandle.Close()
             Return False
 
         End Try
@@ -168,6 +170,7 @@ Public Module clsLogToFile 'Write to log file b/c cannot write to System Log (to
         Next asm
 
         Dim comparer As AsmComparer = New AsmComparer()
+        loadedAsm.Sort(comparer)
 
         For Each frmMain As [Assembly] In loadedAsm
             ' The executable's own assembly is skipped by comparing its path to ExecutablePath,

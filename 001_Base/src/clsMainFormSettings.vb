@@ -210,8 +210,8 @@ Public Class clsMainFormSettings
             End If
 
             ' Reading Item loads any stored value. When nothing is stored, the value passed in
-            ' becomes the current value.
-            If oMySetngs.Item(SetngNameStr) Is Nothing Then
+            ' becomes the current value; a value type then reads as its empty default, not Nothing.
+            If oMySetngs.Item(SetngNameStr) Is Nothing OrElse oMySetngs.PropertyValues(SetngNameStr).UsingDefaultValue Then
                 oMySetngs.PropertyValues(SetngNameStr).PropertyValue = DfltValueObj
             End If
         End If

@@ -27,7 +27,7 @@ Public Class clsPrintLocalReportNoPreview
     End Sub
 
     Private Sub Export()
-        Dim deviceInfo As String = "<DeviceInfo>  <OutputFormat>EMF</OutputFormat><PageWidth>" & m_dPageWidth.ToString & "in</PageWidth><PageHeight>" & m_dPageHeight.ToString & "in</PageHeight></DeviceInfo>"
+        Dim deviceInfo As String = "<DeviceInfo>  <OutputFormat>EMF</OutputFormat><PageWidth>" & m_dPageWidth.ToString(Globalization.CultureInfo.InvariantCulture) & "in</PageWidth><PageHeight>" & m_dPageHeight.ToString(Globalization.CultureInfo.InvariantCulture) & "in</PageHeight></DeviceInfo>"
         Dim warnings As Warning() = Nothing
         m_streams = New List(Of Stream)()
 
@@ -40,7 +40,8 @@ Public Class clsPrintLocalReportNoPreview
         Catch ex As Exception
 
             Dim exx As Exception
-            exx = ex.InnerException
+            ' The error itself is reported first, then each inner one.
+            exx = ex
             Do While exx IsNot Nothing
                 If clsError.FormatErrorText(exx, "") = True Then
                     Environment.Exit(0)
@@ -77,6 +78,7 @@ Public Class clsPrintLocalReportNoPreview
 
         ' Draw the report content
         ev.Graphics.DrawImage(pageImage, adjustedRect)
+        pageImage.Dispose()
 
         ' Prepare for the next page. Make sure we haven't hit the end.
         m_currentPageIndex += 1
@@ -94,12 +96,12 @@ Public Class clsPrintLocalReportNoPreview
         printDoc.DefaultPageSettings.PaperSize = ps
         printDoc.PrinterSettings.DefaultPageSettings.PaperSize = ps
         printDoc.DefaultPageSettings.Margins = New Margins(0, 0, 0, 0)   ' Set some margins if necessary.
+        printDoc.PrinterSettings.PrinterName = m_sPrinterName
         If Not printDoc.PrinterSettings.IsValid Then
 
-            Throw New Exception("Error: cannot find the default printer.")
+            Throw New Exception("Error: cannot find the printer " & m_sPrinterName & ".")
 
         Else
-            printDoc.PrinterSettings.PrinterName = m_sPrinterName
 
             AddHandler printDoc.PrintPage, AddressOf PrintPage
             m_currentPageIndex = 0

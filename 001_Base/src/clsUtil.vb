@@ -99,7 +99,7 @@ Public Class clsUtil
     Public Shared Function IIFStr(ByVal oExpression As Object, ByVal oTestValue As Object, ByVal oValueTrue As Object, ByVal sValueFalse As String) As Object
         If oExpression Is Nothing Then
             Return String.Empty
-        ElseIf oExpression Is oTestValue Then 'should never happen i.e Is Nothing
+        ElseIf Object.Equals(oExpression, oTestValue) Then 'should never happen i.e Is Nothing
             Return oValueTrue
         Else
             Return sValueFalse
@@ -108,7 +108,7 @@ Public Class clsUtil
 
     'Always returns a double which can be zero
     Public Shared Function BetterCDbl(ByVal oExpression As Object) As Double
-        If IsDBNull(oExpression) Or oExpression.ToString = String.Empty Then
+        If IsDBNull(oExpression) Or Convert.ToString(oExpression) = String.Empty Then
             Return 0
         Else
             Return CDbl(oExpression)
@@ -117,7 +117,7 @@ Public Class clsUtil
 
     'Always returns a boolean which can be false
     Public Shared Function BetterCBool(ByVal oExpression As Object) As Boolean
-        If IsDBNull(oExpression) Or oExpression.ToString = String.Empty Then
+        If IsDBNull(oExpression) Or Convert.ToString(oExpression) = String.Empty Then
             Return False
         Else
             Return CBool(oExpression)
@@ -131,11 +131,11 @@ Public Class clsUtil
         Dim MyDate As DateTime = DateTime.Now
 
         MyDate = Convert.ToDateTime(MyDate.ToString())
-        Dim DateTimeStr = MyDate.ToString("MM-dd-yyyy HH:m:ss")
+        Dim DateTimeStr = MyDate.ToString("MM-dd-yyyy HH:mm:ss")
 
         Dim enUS As New CultureInfo("en-US", True)
 
-        Dim dateTimeFromString As DateTime = DateTime.ParseExact(DateTimeStr, "MM-dd-yyyy HH:m:ss", enUS)
+        Dim dateTimeFromString As DateTime = DateTime.ParseExact(DateTimeStr, "MM-dd-yyyy HH:mm:ss", enUS)
 
         Return DateTimeStr
 
@@ -148,11 +148,11 @@ Public Class clsUtil
         Dim MyDate As DateTime = DateTime.Now
 
         MyDate = Convert.ToDateTime(MyDate.ToString())
-        Dim DateTimeStr = MyDate.ToString("MM-dd-yyyy HH:m:ss")
+        Dim DateTimeStr = MyDate.ToString("MM-dd-yyyy HH:mm:ss")
 
         Dim enUS As New CultureInfo("en-US", True)
 
-        Dim dateTimeFromString As DateTime = DateTime.ParseExact(DateTimeStr, "MM-dd-yyyy HH:m:ss", enUS)
+        Dim dateTimeFromString As DateTime = DateTime.ParseExact(DateTimeStr, "MM-dd-yyyy HH:mm:ss", enUS)
 
         Return dateTimeFromString
 
@@ -198,7 +198,7 @@ Public Class clsUtil
 
         Dim MyDate1 As DateTime = DateTime.Parse(dDate.ToString(), CultureInfo.CurrentCulture.DateTimeFormat)
 
-        Return MyDate1.ToString("MM/dd/yyyy")
+        Return MyDate1.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture)
 
     End Function
 
@@ -207,7 +207,7 @@ Public Class clsUtil
 
         Dim MyDate1 As DateTime = DateTime.Parse(dDate.ToString(), CultureInfo.CurrentCulture.DateTimeFormat)
 
-        Return MyDate1.ToString("MM/dd/yyyy").Replace("/", "").Replace("-", "")
+        Return MyDate1.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture).Replace("/", "").Replace("-", "")
 
     End Function
 
@@ -216,7 +216,7 @@ Public Class clsUtil
 
         Dim MyDate1 As DateTime = DateTime.Parse(dDate.ToString(), CultureInfo.CurrentCulture.DateTimeFormat)
 
-        Return MyDate1.ToString("MM/dd/yyyy").Replace("/", "").Replace("-", "")
+        Return MyDate1.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture).Replace("/", "").Replace("-", "")
 
     End Function
 
@@ -398,7 +398,7 @@ Public Class clsUtil
     Public Function BitSet(Number As Long, Bit As Long) As Long
 
         If Bit = 31 Then
-            Number = Number Or &H80000000
+            Number = Number Or &H80000000L
         Else
             Number = Number Or 2 ^ Bit
         End If
@@ -412,7 +412,7 @@ Public Class clsUtil
         BitIsSet = False
 
         If Bit = 31 Then
-            If Number And &H80000000 Then BitIsSet = True
+            If Number And &H80000000L Then BitIsSet = True
         Else
             If Number And 2 ^ Bit Then BitIsSet = True
         End If
@@ -481,7 +481,8 @@ Public Class clsUtil
     Public Shared Sub MarkDuplicatesInArrray(ByVal sOrigArray() As String, ByRef bMarkDuplicates() As Boolean)
 
         Dim i As Integer
-        Dim colMatch As New Collection
+        ' Keys of a Dictionary compare case-sensitively, unlike those of a Collection.
+        Dim colMatch As New Collections.Generic.Dictionary(Of String, String)
         ReDim bMarkDuplicates(0 To sOrigArray.Length - 1)
 
         ' Loop through the source array
@@ -499,7 +500,7 @@ Public Class clsUtil
     Public Shared Sub MarkUniqueInArrray(ByVal sOrigArray() As String, ByRef bMarkUnique() As Boolean)
 
         Dim i As Integer
-        Dim colMatch As New Collection
+        Dim colMatch As New Collections.Generic.Dictionary(Of String, String)
         ReDim bMarkUnique(0 To sOrigArray.Length - 1)
 
         ' Loop through the source array

@@ -241,15 +241,16 @@ L0:
             oActiveDoc.ActiveLayout.ConfigName = Value
         Else
             MessageBox.Show("AutoCAD is not responding!" & vbNewLine & "Please verify if AutoCAD is waiting for a user input, and then click the OK button to try again." & vbNewLine & "(Plotter Name)", "Attention!", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Return "AutoCAD is not responding!"
         End If
         ' Returning here keeps the success path from falling into the error handler. Any error
-        ' other than the invalid-printer number also returns "".
+        ' other than the invalid-printer number returns its description.
         Return ""
 L0:
         If Err.Number = -2145386493 Then
             Return "Printer name is invalid."
         End If
-        Return ""
+        Return Err.Description
     End Function
 
     Public ReadOnly Property GetMediaSizes() As Object()
@@ -512,6 +513,8 @@ L0:
                 Return False
 
             Catch ex As Exception
+                ' The last attempt's error is handed back with the False.
+                sReturnMessage = ex.Message
                 ResponsiveSleep(100 * CrtTransferAttemps)
             End Try
         Next CrtTransferAttemps

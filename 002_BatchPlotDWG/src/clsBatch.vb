@@ -343,7 +343,8 @@ Public Class clsBatch
         ' only in that case.
         If sResult = "" Then
             Try
-                Me.PaperSize = m_sPaperName
+                ' With the size saved in the drawing, the layout keeps its own paper.
+                If bUseSizeSavedInDoc = False Then Me.PaperSize = m_sPaperName
             Catch ex As Exception
                 ' A rejected paper name is logged, but plotting still goes ahead. The status
                 ' written here is replaced by the final result below.
@@ -379,22 +380,20 @@ Public Class clsBatch
         Me.PlotOrigin(m_oForm1.txtPlotOffset_X.Text, m_oForm1.txtPlotOffset_Y.Text)
 
         'Plot and wait for completion (synchronous).
-        If bUseSizeSavedInDoc = False Then
-            If m_oForm1.chkUse_Spooler.Checked Then
-                ' Copies are repeated only through the spooler, where each pass plots to the spool
-                ' path and is then spliced. An iNumberCopies of 0 or less plots nothing. The
-                ' direct path below plots once, whatever iNumberCopies holds.
-                For intCount As Integer = 1 To iNumberCopies
+        If m_oForm1.chkUse_Spooler.Checked Then
+            ' Copies are repeated only through the spooler, where each pass plots to the spool
+            ' path and is then spliced. An iNumberCopies of 0 or less plots nothing. The
+            ' direct path below plots once, whatever iNumberCopies holds.
+            For intCount As Integer = 1 To iNumberCopies
 
-                    bPrinted = Me.PlotToFileActiveDoc(clsPrint.m_sSpoolPath, True, m_sPrinterName)
+                bPrinted = Me.PlotToFileActiveDoc(clsPrint.m_sSpoolPath, True, m_sPrinterName)
 
-                    If m_oForm1.chkUse_Spooler.Checked = True Then
-                        clsPrint.SpliceFiles(m_sPrinterName)
-                    End If
-                Next
-            Else
-                bPrinted = Me.PlotActiveDoc
-            End If
+                If m_oForm1.chkUse_Spooler.Checked = True Then
+                    clsPrint.SpliceFiles(m_sPrinterName)
+                End If
+            Next
+        Else
+            bPrinted = Me.PlotActiveDoc
         End If
 
 
@@ -540,8 +539,11 @@ Public Class clsBatch
                     End If
                 Else
                     'Plot and wait for completion (synchronous).
-                    Me.PlotToFileActiveDoc(sExportPath, True, m_sPrinterName)
-                    dtFiles.Rows(i)("Status") = "Exported OK."
+                    If Me.PlotToFileActiveDoc(sExportPath, True, m_sPrinterName) Then
+                        dtFiles.Rows(i)("Status") = "Exported OK."
+                    Else
+                        dtFiles.Rows(i)("Status") = "Error Exporting."
+                    End If
                 End If
 
                 Application.DoEvents()
@@ -825,6 +827,8 @@ Public Class clsBatch
                 dtFiles.Rows(i)("Status") = "Processing..."
                 Application.DoEvents()
 
+                ' Each drawing starts clear of the last one's result.
+                sResult = ""
                 If m_oForm1.chkPurgeAll.Checked Then
                     '2.5) Purge all to eliminate reactors.
                     sResult = PurgeAll()
@@ -1050,8 +1054,19 @@ Public Class clsBatch
                 dtFiles.Rows(i)("Status") = "Reading..."
                 Application.DoEvents()
 
-                Rename_Block_Definitions(dtTemp, dtOldNames, dtNewNames, m_oForm1.UserDGV1_BatchResults.DataGridView1)
+                If Rename_Block_Definitions(dtTemp, dtOldNames, dtNewNames, m_oForm1.UserDGV1_BatchResults.DataGridView1) = "" Then
+                    dtFiles.Rows(i)("Status") = "Read OK."
+                Else
+                    dtFiles.Rows(i)("Status") = "Error!"
+                End If
 
+                'Close and save the document.
+                If m_oForm1.tabFileSelection.SelectedTab.Text <> "Active Drawing" And m_oForm1.tabFileSelection.SelectedTab.Text <> "All Open Drawings" Then
+                    Dim sClose As String = CloseActiveDocument(True, dtFiles.Rows(i)("Path and File Name").ToString)
+                    If sClose <> "" Then
+                        dtFiles.Rows(i)("Status") = sClose
+                    End If
+                End If
             End If
 
         Next
@@ -1254,6 +1269,14 @@ Public Class clsBatch
                     dtFiles.Rows(i)("Status") = "Error!"
                 End If
 
+                'Close and save the document.
+                If m_oForm1.tabFileSelection.SelectedTab.Text <> "Active Drawing" And m_oForm1.tabFileSelection.SelectedTab.Text <> "All Open Drawings" Then
+                    Dim sClose As String = CloseActiveDocument(True, dtFiles.Rows(i)("Path and File Name").ToString)
+                    If sClose <> "" Then
+                        dtFiles.Rows(i)("Status") = sClose
+                    End If
+                End If
+
                 dtFiles.Rows(i)("Date") = Now()
             End If
 
@@ -1327,6 +1350,14 @@ Public Class clsBatch
                     dtFiles.Rows(i)("Status") = iCount.ToString & " blocks found."
                 Else
                     dtFiles.Rows(i)("Status") = "Error!"
+                End If
+
+                'Close and save the document.
+                If m_oForm1.tabFileSelection.SelectedTab.Text <> "Active Drawing" And m_oForm1.tabFileSelection.SelectedTab.Text <> "All Open Drawings" Then
+                    Dim sClose As String = CloseActiveDocument(True, dtFiles.Rows(i)("Path and File Name").ToString)
+                    If sClose <> "" Then
+                        dtFiles.Rows(i)("Status") = sClose
+                    End If
                 End If
             End If
 

@@ -126,9 +126,9 @@ Public Class clsDGV_to_XLS
                         If Form1.btnExit.Text = "Exit" Then Exit Sub
                         RaiseEvent clsDGV_to_XLS_Event("Row: " & iRow.ToString & " of " & dgv.Rows.Count.ToString)
 
-                        ' iRowOnTab is already 2 on the first row, so 2 / 50000 rounds up to sheet
-                        ' "1". The 50000th grid row gives 50001 and lands on sheet "2".
-                        sTable = CInt(Math.Ceiling(iRowOnTab / 50000)).ToString
+                        ' iRowOnTab is already 2 on the first row, so 2 / 65000 rounds up to sheet
+                        ' "1". The 65000th grid row gives 65001 and lands on sheet "2", as iTabs counts.
+                        sTable = CInt(Math.Ceiling(iRowOnTab / 65000)).ToString
 
                         sRows = String.Empty
                         ' ODBC binds "?" placeholders by position, so parameters must be added in
@@ -138,12 +138,12 @@ Public Class clsDGV_to_XLS
                             If r Is Nothing Then System.Diagnostics.Debugger.Break()
                             For X As Integer = 0 To UBound(sColumnTitles)
                                 ' A cell with no value is sent as an empty string.
-                                If r.Cells(sColumnTitles(X)).Value Is Nothing Then
+                                If CellByHeader(r, sColumnTitles(X)).Value Is Nothing Then
                                     sRows = sRows & "?,"
                                     cmdODBC.Parameters.AddWithValue("@p" & X.ToString, String.Empty)
                                 Else
                                     sRows = sRows & "?,"
-                                    cmdODBC.Parameters.AddWithValue("@p" & X.ToString, r.Cells(sColumnTitles(X)).Value.ToString)
+                                    cmdODBC.Parameters.AddWithValue("@p" & X.ToString, CellByHeader(r, sColumnTitles(X)).Value.ToString)
                                 End If
                             Next
                             sRows = Mid(sRows, 1, Len(sRows) - 1)
@@ -155,10 +155,11 @@ Public Class clsDGV_to_XLS
                             sSQL = Replace(sSQL, "COLUMNS", sColumns)
                             cmdODBC.CommandText = sSQL
                             cmdODBC.Connection = cnODBC
-                            ' A row whose insert throws is skipped with no message, and the loop
-                            ' moves on to the next row.
+                            ' A row whose insert throws is reported and skipped, and the loop moves
+                            ' on to the next row.
                             cmdODBC.ExecuteNonQuery()
                         Catch ex As Exception
+                            Base.clsError.FormatErrorText(ex, sSQL)
                         End Try
                     Next
                     cnODBC.Close()
@@ -229,8 +230,9 @@ Public Class clsDGV_to_XLS
 
         'Add tabs if necessary
         Dim iTabs As Integer
-        ' Example: 130000 rows give Int(2) + 1 = 3 sheets.
-        iTabs = CInt(Int(dgv.Rows.Count() / 65000)) + 1
+        ' A sheet holds 64999 rows below its header. Example: 130000 rows give Int(2.00001) + 1 = 3
+        ' sheets.
+        iTabs = CInt(Int((dgv.Rows.Count() - 1) / 64999)) + 1
         If iTabs < 1 Then iTabs = 1
 
         If sColumnTitles Is Nothing Then
@@ -287,12 +289,13 @@ Public Class clsDGV_to_XLS
 
             Try
                 For X As Integer = 0 To UBound(sColumnTitles)
-                    ' If a value is Nothing or a title matches no cell, the catch leaves the rest
-                    ' of that row blank.
-                    oExcel.MyWorkBook.Sheets(CStr(iTab)).Cells(iRow, X + 1) = dr.Cells(sColumnTitles(X)).Value.ToString
+                    ' A cell with no value is written as an empty string. If a title matches no
+                    ' column header, the catch reports it and leaves the rest of that row blank.
+                    oExcel.MyWorkBook.Sheets(CStr(iTab)).Cells(iRow, X + 1) = Convert.ToString(CellByHeader(dr, sColumnTitles(X)).Value)
 
                 Next X
             Catch ex As Exception
+                Base.clsError.FormatErrorText(ex, "")
             End Try
         Next dr
 
@@ -335,7 +338,7 @@ Public Class clsDGV_to_XLS
 
         'Add tabs if necessary
         Dim iTabs As Integer
-        iTabs = CInt(Int(dgv.Rows.Count() / 65000)) + 1
+        iTabs = CInt(Int((dgv.Rows.Count() - 1) / 64999)) + 1
         If iTabs < 1 Then iTabs = 1
 
         If sColumnTitles Is Nothing Then
@@ -385,17 +388,18 @@ Public Class clsDGV_to_XLS
 
             Try
                 For X As Integer = 0 To UBound(sColumnTitles)
-                    oExcel.MyWorkBook.Sheets(CStr(iTab)).Cells(iRow, X + 1) = dr.Cells(sColumnTitles(X)).Value.ToString
+                    oExcel.MyWorkBook.Sheets(CStr(iTab)).Cells(iRow, X + 1) = Convert.ToString(CellByHeader(dr, sColumnTitles(X)).Value)
 
                     ' The link indexes are zero-based positions in sColumnTitles, not Excel column
                     ' numbers. For example, 0 links the first title's column, and a value outside
                     ' the range links nothing.
                     If iLinkOnColumn1 = X Or iLinkOnColumn2 = X Then
                         ' The cell text is used as both the link address and the displayed text.
-                        oExcel.MyWorkBook.Sheets(CStr(iTab)).Hyperlinks.Add(Anchor:=oExcel.MyWorkBook.Sheets(CStr(iTab)).Cells(iRow, X + 1), Address:=dr.Cells(sColumnTitles(X)).Value.ToString, TextToDisplay:=dr.Cells(sColumnTitles(X)).Value.ToString)
+                        oExcel.MyWorkBook.Sheets(CStr(iTab)).Hyperlinks.Add(Anchor:=oExcel.MyWorkBook.Sheets(CStr(iTab)).Cells(iRow, X + 1), Address:=Convert.ToString(CellByHeader(dr, sColumnTitles(X)).Value), TextToDisplay:=Convert.ToString(CellByHeader(dr, sColumnTitles(X)).Value))
                     End If
                 Next X
             Catch ex As Exception
+                Base.clsError.FormatErrorText(ex, "")
             End Try
         Next dr
 
@@ -405,5 +409,16 @@ Public Class clsDGV_to_XLS
         oExcel = Nothing
         MsgBox("Finished exporting to Excel.")
     End Sub
+
+    ''' <summary>
+    ''' The row's cell under the column whose header text is sHeaderText; titles are header texts,
+    ''' which need not be the columns' names.
+    ''' </summary>
+    Private Shared Function CellByHeader(ByVal dr As DataGridViewRow, ByVal sHeaderText As String) As DataGridViewCell
+        For Each oCell As DataGridViewCell In dr.Cells
+            If oCell.OwningColumn.HeaderText = sHeaderText Then Return oCell
+        Next
+        Return dr.Cells(sHeaderText)
+    End Function
 
 End Class

@@ -146,6 +146,7 @@ Public Class clsPrint
 
         'Free the unmanaged memory that you allocated earlier
         Marshal.FreeCoTaskMem(pUnmanagedBytes)
+        FS.Close()
 
         Return bResult
     End Function
@@ -156,7 +157,8 @@ Public Class clsPrint
         Dim oScriptingFileSystemObj As Object = _
                 CreateObject("Scripting.FileSystemObject")
 
-        For iLoop As Integer = 1 To iCopies
+        ' The last copy is the File.Copy below, so the loop sends one fewer.
+        For iLoop As Integer = 2 To iCopies
             ' The printer name is used as a copy destination, so it has to name something the file
             ' system can write to, such as a port or share.
             Call oScriptingFileSystemObj.Copyfile(szFileName, szPrinterName, True)
@@ -311,12 +313,15 @@ Public Class clsPrint
     Public Shared Sub Spooling(ByVal sPrinterName As String)
 
         If File.Exists(m_sSpoolPath & m_sSplicedFileName) Then
-            clsPrint.SendFileToPrinter(sPrinterName, m_sSpoolPath & m_sSplicedFileName, 1)
-            ' Runs pending finalizers so any stream still holding the file releases it before the
-            ' delete.
-            GC.Collect()
-            GC.WaitForPendingFinalizers()
-            File.Delete(m_sSpoolPath & m_sSplicedFileName)
+            ' The spliced file is deleted only once it reached the printer; otherwise it stays for
+            ' the next send.
+            If clsPrint.SendFileToPrinter(sPrinterName, m_sSpoolPath & m_sSplicedFileName, 1) Then
+                ' Runs pending finalizers so any stream still holding the file releases it before the
+                ' delete.
+                GC.Collect()
+                GC.WaitForPendingFinalizers()
+                File.Delete(m_sSpoolPath & m_sSplicedFileName)
+            End If
         Else
             clsLogToFile.WriteToErrorLog(clsLogToFile.Title.SYSTEM_ERROR_LOG, "Plot file not found. Verify that the selected plotter functions correctly. PrinterName: " & sPrinterName, "")
         End If
@@ -349,10 +354,12 @@ Public Class clsPrint
                 End If
             Next
             PrintDocument1.Print()
-            ' Removing the handler keeps repeat calls from attaching it more than once.
+            ' Removing the handler, here and on failure, keeps repeat calls from attaching it more
+            ' than once.
             RemoveHandler PrintDocument1.PrintPage, AddressOf GraphicPrint
             Return True
         Catch ex As Exception
+            RemoveHandler PrintDocument1.PrintPage, AddressOf GraphicPrint
             clsError.FormatErrorText(ex, "")
 
             Return False
@@ -369,7 +376,8 @@ Public Class clsPrint
         Dim iHeightFactor As Double = height / e.MarginBounds.Height
 
         If iWidthFactor > 1 Or iHeightFactor > 1 Then
-            If iWidthFactor < iHeightFactor Then
+            ' The larger factor fits both sides inside the margins.
+            If iWidthFactor > iHeightFactor Then
                 width = width / iWidthFactor
                 height = height / iWidthFactor
             Else
@@ -383,6 +391,7 @@ Public Class clsPrint
             e.PageSettings.Landscape = False
         End If
         e.Graphics.DrawImage(img, 0, 0, CInt(width), CInt(height))
+        img.Dispose()
     End Sub
 #End Region
 #End Region

@@ -109,7 +109,7 @@ Namespace Business
                 Return DataAccessObject.SaveDataSet(ds)
             Else
                 ' -1 means validation failed, and the messages are in
-                ' BusinessRuleObject.BrokenRules. A failed OLE DB save returns 0 instead.
+                ' BusinessRuleObject.BrokenRules. A failed OLE DB save returns -1 as well.
                 Return -1
             End If
         End Function
@@ -167,47 +167,49 @@ Namespace Business
         End Sub
 
         Public Function CheckRequiredFields(ByVal ds As DataSet, ByVal tableName As String) As Boolean
-            ' Only the first row is checked, and a table with no rows throws here.
-            Dim row As DataRow = ds.Tables(tableName).Rows(0)
+            ' Every row is checked except deleted ones, and a table with no rows breaks no rule.
             Dim s As String
             Dim RequiredField As Boolean
 
-            Dim Enumerator As StringEnumerator = RequiredFields.GetEnumerator
-            While Enumerator.MoveNext
-                Dim d As String
-                Dim f As String
-                s = Enumerator.Current
-                d = ""
-                f = ""
-                ' An entry is either "column" or "column, label". For example, "CustName, Customer
-                ' name" checks CustName and reports "Customer name is a required field". A leading
-                ' comma makes the whole entry the column name.
-                Dim i As Integer = s.IndexOf(",")
-                If i > 0 Then
-                    d = s.Substring(0, i).Trim
-                    f = s.Substring(i + 1).Trim
-                Else
-                    d = s
-                    f = s
-                End If
-                ' Null columns hold DBNull and fall to Case Else, so they are not reported. A zero
-                ' Int32 or Decimal counts as missing.
-                Select Case row(d).GetType.ToString
-                    Case "System.String"
-                        RequiredField = (row(d).ToString = "")
-                    Case "System.Int32"
-                        RequiredField = (CInt(row(d)) = 0)
-                    Case "System.DateTime"
-                        RequiredField = (row(d).ToString = "")
-                    Case "System.Decimal"
-                        RequiredField = (CDec(row(d)) = 0)
-                    Case Else
-                        RequiredField = False
-                End Select
-                If RequiredField Then
-                    AddBrokenRule(f.ToString & " is a required field")
-                End If
-            End While
+            For Each row As DataRow In ds.Tables(tableName).Rows
+                If row.RowState = DataRowState.Deleted Then Continue For
+                Dim Enumerator As StringEnumerator = RequiredFields.GetEnumerator
+                While Enumerator.MoveNext
+                    Dim d As String
+                    Dim f As String
+                    s = Enumerator.Current
+                    d = ""
+                    f = ""
+                    ' An entry is either "column" or "column, label". For example, "CustName, Customer
+                    ' name" checks CustName and reports "Customer name is a required field". A leading
+                    ' comma makes the whole entry the column name.
+                    Dim i As Integer = s.IndexOf(",")
+                    If i > 0 Then
+                        d = s.Substring(0, i).Trim
+                        f = s.Substring(i + 1).Trim
+                    Else
+                        d = s
+                        f = s
+                    End If
+                    ' Null columns hold DBNull and fall to Case Else, so they are not reported. A zero
+                    ' Int32 or Decimal counts as missing.
+                    Select Case row(d).GetType.ToString
+                        Case "System.String"
+                            RequiredField = (row(d).ToString = "")
+                        Case "System.Int32"
+                            RequiredField = (CInt(row(d)) = 0)
+                        Case "System.DateTime"
+                            RequiredField = (row(d).ToString = "")
+                        Case "System.Decimal"
+                            RequiredField = (CDec(row(d)) = 0)
+                        Case Else
+                            RequiredField = False
+                    End Select
+                    If RequiredField Then
+                        AddBrokenRule(f.ToString & " is a required field")
+                    End If
+                End While
+            Next
             ' True only when no rules are broken, including any that were added before this call.
             Return BrokenRuleCount = 0
         End Function

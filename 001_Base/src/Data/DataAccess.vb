@@ -93,8 +93,9 @@ Namespace Data
         End Function
 
         Public Overrides Function GetDataSet(ByVal command As String, ByVal tableName As String) As DataSet
+            Dim connection As IDbConnection = Nothing
             Try
-                Dim connection As IDbConnection = Me.OpenConnection()
+                connection = Me.OpenConnection()
                 Dim selectCommand As IDbCommand = Me.CreateCommand(command, connection)
                 Dim ds As New CDataSet
                 ds.DataAdapter = New OdbcDataAdapter(DirectCast(selectCommand, OdbcCommand))
@@ -107,6 +108,10 @@ Namespace Data
                 ' returned, so callers must check for Nothing.
                 clsError.FormatErrorText(ex, command)
                 Return Nothing
+            Finally
+                ' Fill leaves an open connection open. It is closed, not disposed, so the adapter
+                ' kept in the CDataSet can open it again to save.
+                If connection IsNot Nothing Then connection.Close()
             End Try
         End Function
 
@@ -150,7 +155,9 @@ Namespace Data
         Public Overrides Function ExecuteNonQuery(ByVal sSQL As String) As Integer
             Try
                 ' A failure returns 0, the same value as a statement that affected no rows.
-                Return New OdbcCommand(sSQL, DirectCast(OpenConnection(), OdbcConnection)).ExecuteNonQuery
+                Using Connection As OdbcConnection = DirectCast(OpenConnection(), OdbcConnection)
+                    Return New OdbcCommand(sSQL, Connection).ExecuteNonQuery
+                End Using
             Catch ex As Exception
                 clsError.FormatErrorText(ex, sSQL)
                 Return 0
@@ -233,6 +240,7 @@ Namespace Data
                 ' "no value" from an error.
                 ExecuteScalar = New OdbcCommand(sSQL, mySQLServerObject).ExecuteScalar()
             Catch ex As Exception
+                clsError.FormatErrorText(ex, sSQL)
                 ExecuteScalar = 0
             Finally
                 ' Runs on success and on error, so the connection is always closed.
@@ -246,7 +254,13 @@ Namespace Data
             Dim mySQLServerObject As OdbcConnection = DirectCast(Me.OpenConnection(), OdbcConnection)
             Try
                 If mySQLServerObject.State <> ConnectionState.Open Then mySQLServerObject.Open()
-                GetSchema = mySQLServerObject.GetSchema()
+                ' As in the OLE DB version, an empty or Nothing name returns the list of metadata
+                ' collections.
+                If Len(sSQL) > 0 Then
+                    GetSchema = mySQLServerObject.GetSchema(sSQL, sRestrictions)
+                Else
+                    GetSchema = mySQLServerObject.GetSchema()
+                End If
             Catch ex As Exception
                 GetSchema = Nothing
             Finally
@@ -324,11 +338,11 @@ Namespace Data
             da.InsertCommand = cb.GetInsertCommand()
 
             Try
-                ' Any failure, including a concurrency violation, returns 0, the same as a save
-                ' with no changed rows.
+                ' Any failure, including a concurrency violation, is reported and returns -1.
                 Return da.Update(ds, ds.Tables(0).ToString)
             Catch ex As Exception
-                Return 0
+                clsError.FormatErrorText(ex, "")
+                Return -1
             End Try
         End Function
 
@@ -453,15 +467,19 @@ Namespace Data
         Public Overrides Function GetSchema(ByVal sCollectionName As String, _
                                             ByRef sRestrictions As String()) As System.Data.DataTable
             Dim mySQLServerObject As OleDbConnection = DirectCast(Me.OpenConnection(), OleDbConnection)
-            mySQLServerObject.Open()
+            Try
+                mySQLServerObject.Open()
 
-            ' Len of Nothing is 0, so an empty or Nothing name returns the list of metadata
-            ' collections. Otherwise sRestrictions filters the named collection by position.
-            If Len(sCollectionName) > 0 Then
-                GetSchema = mySQLServerObject.GetSchema(sCollectionName, sRestrictions)
-            Else
-                GetSchema = mySQLServerObject.GetSchema
-            End If
+                ' Len of Nothing is 0, so an empty or Nothing name returns the list of metadata
+                ' collections. Otherwise sRestrictions filters the named collection by position.
+                If Len(sCollectionName) > 0 Then
+                    GetSchema = mySQLServerObject.GetSchema(sCollectionName, sRestrictions)
+                Else
+                    GetSchema = mySQLServerObject.GetSchema
+                End If
+            Finally
+                mySQLServerObject.Close()
+            End Try
         End Function
 
     End Class
