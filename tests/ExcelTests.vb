@@ -103,6 +103,7 @@ Public Class ExcelAndMailTests
                 Assert.True(oExcel.Visible)
             Finally
                 oUsersExcel.Kill()
+                oUsersExcel.WaitForExit()
             End Try
         End Using
     End Sub
