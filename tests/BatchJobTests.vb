@@ -22,7 +22,7 @@ Public Class BatchJobTests
 
     Public Sub New()
         Directory.CreateDirectory(m_sFolder)
-        CloseAll(False)
+        CloseAll()
         m_sA = MakeDrawing("A")
         m_sB = MakeDrawing("B")
         m_oForm.Show()
@@ -32,7 +32,7 @@ Public Class BatchJobTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        CloseAll(False)
+        CloseAll()
         m_oForm.Dispose()
     End Sub
 
@@ -165,7 +165,7 @@ Public Class BatchJobTests
         Dim dtResults As DataTable = Start(m_oForm.tabRenameBlockDefinitions)
         Assert.Equal(2, dtResults.Select("[Old block definition name] = 'BLK_A' AND [New block definition name] = 'BLK_RENAMED' AND [Status] = 'Renamed.'").Length)
         Assert.Equal(2, dtResults.Rows.Count)
-        CloseAll(False)
+        CloseAll()
         Dim oDoc As Object = m_oAcad.Documents.Open(m_sA, True)
         Assert.Equal("BLK_EMPTY,BLK_RENAMED,BLK_UNUSED", BlockNames(oDoc))
         Assert.Equal("BLK_RENAMED", oDoc.PaperSpace.Item(0).Name)
@@ -194,7 +194,7 @@ Public Class BatchJobTests
         Dim dtResults As DataTable = Start(m_oForm.tabReplaceBlocks)
         Assert.Equal(4, dtResults.Select("[Status] = 'Replaced by BLK_A_NEW.'").Length)
         Assert.Equal(6, dtResults.Select("[Status] = 'Definition deleted.'").Length)
-        CloseAll(False)
+        CloseAll()
         Dim oDoc As Object = m_oAcad.Documents.Open(m_sB, True)
         Assert.Equal("BLK_A_NEW,BLK_EMPTY_NEW,BLK_UNUSED_NEW", BlockNames(oDoc))
         Assert.Equal(3, oDoc.Blocks.Item("BLK_A_NEW").Count)
@@ -205,7 +205,7 @@ Public Class BatchJobTests
     <Fact>
     Public Sub ArrangeBlocks_LaysTheReferencesOutInOrder()
         Assert.Equal("2 blocks found.|2 blocks found.", Statuses(Start(m_oForm.tabArrangeBlocks)))
-        CloseAll(False)
+        CloseAll()
         Dim oDoc As Object = m_oAcad.Documents.Open(m_sA, True)
         Dim oBlockA As Object = oDoc.ModelSpace.Item(0).InsertionPoint
         Dim oBlockEmpty As Object = oDoc.ModelSpace.Item(1).InsertionPoint
@@ -264,7 +264,7 @@ Public Class BatchJobTests
 
     <Fact>
     Public Sub AllOpenDrawings_RunsTheJobOnEachDrawingOpenInAutoCAD()
-        CloseAll(False)
+        CloseAll()
         m_oAcad.Documents.Open(m_sA, False)
         m_oAcad.Documents.Open(m_sB, False)
         m_oForm.tabFileSelection.SelectedTab = m_oForm.tabAllOpenDrawings
@@ -376,12 +376,11 @@ Public Class BatchJobTests
     End Function
 
     ''' <summary>
-    ''' Closes every drawing; with bSave, those that have a file are saved (not the blank one the
-    ''' window adds to AutoCAD when none is open).
+    ''' Closes every drawing without saving: the editing jobs save their drawings themselves.
     ''' </summary>
-    Private Sub CloseAll(ByVal bSave As Boolean)
+    Private Sub CloseAll()
         For Each oDoc As Object In m_oAcad.Documents
-            oDoc.Close(bSave AndAlso oDoc.FullName <> "")
+            oDoc.Close(False)
         Next
     End Sub
 
