@@ -63,10 +63,9 @@ Public Class clsAcadPlotLateBind
         End Get
         Set(ByVal iPlotRotation As Integer)
             Dim i As Integer
-            ' ac1_2in_1ft is 10 and is used here only as the attempt count. After Exit For, i
-            ' holds the attempt that succeeded. If every attempt failed, i is 11, which is also
-            ' logged.
-            For i = 1 To ac1_2in_1ft
+            ' Up to 10 attempts. After Exit For, i holds the attempt that succeeded. If every
+            ' attempt failed, i is 11, which is also logged.
+            For i = 1 To 10
                 Try
                     oActiveDoc.ActiveLayout.PlotRotation = iPlotRotation
                     Exit For
@@ -109,21 +108,19 @@ Public Class clsAcadPlotLateBind
             Return oActiveDoc.ActiveLayout.PlotType
         End Get
         Set(ByVal Value As Integer)
-            ' The numbers are AutoCAD's AcPlotType values: 2 is Limits and 5 is Layout. Each is
-            ' swapped for the other according to GetActiveSpace, so the requested area is always
-            ' set as the one that matches that space.
-            If Value = 2 And GetActiveSpace() = 0 Then
-                Value = 5
-            ElseIf Value = 5 And GetActiveSpace() = 1 Then
-                Value = 2
-            ElseIf Value = 4 Then 'AcPlotWindow
+            ' Limits and Layout are each swapped for the other according to GetActiveSpace, so the
+            ' requested area is always set as the one that matches that space.
+            If Value = AcPlotType.acLimits And GetActiveSpace() = 0 Then
+                Value = AcPlotType.acLayout
+            ElseIf Value = AcPlotType.acLayout And GetActiveSpace() = 1 Then
+                Value = AcPlotType.acLimits
+            ElseIf Value = AcPlotType.acWindow Then
                 Dim oVariantLowerLeft As Object = Nothing
                 Dim oVariantUpperRight As Object = Nothing
                 oActiveDoc.ActiveLayout.GetWindowToPlot(oVariantLowerLeft, oVariantUpperRight)
-                ' A window whose two corners are equal has no area, so Display (0) is plotted
-                ' instead.
+                ' A window whose two corners are equal has no area, so Display is plotted instead.
                 If oVariantLowerLeft(0) = oVariantUpperRight(0) And oVariantLowerLeft(1) = oVariantUpperRight(1) Then
-                    Value = 0
+                    Value = AcPlotType.acDisplay
                 End If
 
             End If
@@ -158,7 +155,6 @@ Public Class clsAcadPlotLateBind
             Catch ex As Exception
                 ' The return value is still Nothing at this point, so an exception here returns
                 ' Nothing.
-                GetPlotDevices = GetPlotDevices
                 Exit Property
             End Try
 
@@ -166,7 +162,7 @@ Public Class clsAcadPlotLateBind
                 Dim i As Integer
                 ' Success leaves the property at once, so the log line below is reached only after
                 ' all 10 attempts failed, and the result is then Nothing.
-                For i = 1 To ac1_2in_1ft
+                For i = 1 To 10
                     Try
                         .RefreshPlotDeviceInfo()
                         GetPlotDevices = .GetPlotDeviceNames
@@ -196,7 +192,6 @@ Public Class clsAcadPlotLateBind
                     End If
                 End If
             Catch ex As Exception
-                GetPlotDevicesOLD = GetPlotDevicesOLD
                 Exit Property
             End Try
 
@@ -212,7 +207,7 @@ Public Class clsAcadPlotLateBind
             Return oActiveDoc.ActiveLayout.ConfigName
         End Get
         Set(ByVal sPrinterName As String)
-            On Error GoTo L0
+            On Error GoTo ErrorHandler
             If SetOrAddActiveDoc() = True Then
                 oActiveDoc.ActiveLayout.ConfigName = sPrinterName
             Else
@@ -220,7 +215,7 @@ Public Class clsAcadPlotLateBind
                 WriteToErrorLog(Title.Common_Error, "AutoCAD is not responding! Error 07 PlotterName", "")
             End If
             Exit Property
-L0:
+ErrorHandler:
             ' Only the invalid-printer error number is reported. Other errors end the setter
             ' silently.
             If Err.Number = -2145386493 Then
@@ -236,7 +231,7 @@ L0:
     End Property
 
     Public Function Set_PlotterName(ByVal Value As String) As String
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         If SetOrAddActiveDoc() = True Then
             oActiveDoc.ActiveLayout.ConfigName = Value
         Else
@@ -246,7 +241,7 @@ L0:
         ' Returning here keeps the success path from falling into the error handler. Any error
         ' other than the invalid-printer number returns its description.
         Return ""
-L0:
+ErrorHandler:
         If Err.Number = -2145386493 Then
             Return "Printer name is invalid."
         End If
@@ -303,10 +298,10 @@ L0:
                 dXoffset = dXoffset / 25.4
                 dYoffset = dYoffset / 25.4
             End If
-            Dim boPlotOffset(1) As Double
-            boPlotOffset(0) = dXoffset
-            boPlotOffset(1) = dYoffset
-            oActiveDoc.ActiveLayout.PlotOrigin = boPlotOffset
+            Dim dPlotOffset(1) As Double
+            dPlotOffset(0) = dXoffset
+            dPlotOffset(1) = dYoffset
+            oActiveDoc.ActiveLayout.PlotOrigin = dPlotOffset
         Catch ex As Exception
             WriteToErrorLog(Title.Common_Error, ex.Message, "")
         End Try
@@ -319,8 +314,7 @@ L0:
                 ' changes layout state.
                 .RefreshPlotDeviceInfo() 'Paper Units property is available once refreshed
                 PlotPaperUnits = iPlotPaperUnits
-                Dim sPlotName As String = .CanonicalMediaName
-                Return sPlotName
+                Return .CanonicalMediaName
             End With
         End Get
         Set(ByVal value As String)
@@ -463,7 +457,7 @@ L0:
 
     Public Function Export(ByVal sPathConvertedFile As String, ByVal sSelectedPlotter As String, Optional ByRef sReturnMessage As String = "") As Boolean
         Dim lNumResults As Integer
-        Dim iSelSet, oSset, oItem As Object
+        Dim oSelSets, oSset, oItem As Object
 
         ' Up to 11 attempts with a growing pause of 100 ms times the attempt number (100, 200 …
         ' 1100 ms, about 6.6 s in all). An empty layout or an unknown format returns False at once
@@ -471,16 +465,16 @@ L0:
         For CrtTransferAttemps = 1 To 11
             Try
 
-                iSelSet = oActiveDoc.SelectionSets
+                oSelSets = oActiveDoc.SelectionSets
                 ' A set left over under this name is deleted first, because Add fails on a name
                 ' that already exists.
-                For Each oItem In iSelSet
+                For Each oItem In oSelSets
                     If oItem.Name = "MySelSet" Then
-                        iSelSet.Item("MySelSet").Delete()
+                        oSelSets.Item("MySelSet").Delete()
                         Exit For
                     End If
                 Next
-                oItem = iSelSet.Add("MySelSet")
+                oItem = oSelSets.Add("MySelSet")
 
                 oSset = CreateSSet(False, "oSset", 5, lNumResults)
                 If oSset.Count < 1 Then

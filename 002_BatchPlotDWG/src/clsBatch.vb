@@ -366,8 +366,8 @@ Public Class clsBatch
         'Set the plot area
         Me.PlotArea = iPlotArea
 
-        'Force the scale to be custom.
-        Set_PlotScale(0)
+        'Scale the plot to fit the paper.
+        Set_PlotScale(acScaleToFit)
 
         'Center the plot unless the plot area excludes it.
         If iPlotArea <> AcPlotType.acWindow AndAlso iPlotArea <> AcPlotType.acView Then
@@ -522,8 +522,8 @@ Public Class clsBatch
                 'Plot Offset
                 Me.PlotOrigin(m_oForm1.txtPlotOffset_X.Text, m_oForm1.txtPlotOffset_Y.Text)
 
-                'Force the scale to be custom.
-                Me.Set_PlotScale(0)
+                'Scale the plot to fit the paper.
+                Me.Set_PlotScale(acScaleToFit)
 
                 dtFiles.Rows(i)("Status") = "Exporting..."
                 Application.DoEvents()
