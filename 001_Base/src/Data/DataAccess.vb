@@ -63,7 +63,7 @@ Namespace Data
 
         Public MustOverride Function ExecuteScalar(ByVal sSQL As String) As Long
 
-        Public MustOverride Function GetSchema(ByVal sSQL As String, _
+        Public MustOverride Function GetSchema(ByVal sCollectionName As String, _
                                          ByRef sRestrictions As String()) As System.Data.DataTable
 
     End Class
@@ -230,41 +230,41 @@ Namespace Data
         End Function
 
         Public Overrides Function ExecuteScalar(ByVal sSQL As String) As Long
-            Dim mySQLServerObject As OdbcConnection = DirectCast(Me.OpenConnection(), OdbcConnection)
+            Dim myConn As OdbcConnection = DirectCast(Me.OpenConnection(), OdbcConnection)
             Try
                 ' OpenConnection has already opened the connection, so this only opens one that
                 ' was closed.
-                If mySQLServerObject.State <> ConnectionState.Open Then mySQLServerObject.Open()
+                If myConn.State <> ConnectionState.Open Then myConn.Open()
                 ' An empty result comes back as Nothing, which converts to 0. A DBNull or
                 ' non-numeric value fails the conversion and also yields 0, so 0 cannot separate
                 ' "no value" from an error.
-                ExecuteScalar = New OdbcCommand(sSQL, mySQLServerObject).ExecuteScalar()
+                ExecuteScalar = New OdbcCommand(sSQL, myConn).ExecuteScalar()
             Catch ex As Exception
                 clsError.FormatErrorText(ex, sSQL)
                 ExecuteScalar = 0
             Finally
                 ' Runs on success and on error, so the connection is always closed.
-                mySQLServerObject.Close()
+                myConn.Close()
             End Try
         End Function
 
 
-        Public Overrides Function GetSchema(ByVal sSQL As String, _
+        Public Overrides Function GetSchema(ByVal sCollectionName As String, _
                                             ByRef sRestrictions As String()) As System.Data.DataTable
-            Dim mySQLServerObject As OdbcConnection = DirectCast(Me.OpenConnection(), OdbcConnection)
+            Dim myConn As OdbcConnection = DirectCast(Me.OpenConnection(), OdbcConnection)
             Try
-                If mySQLServerObject.State <> ConnectionState.Open Then mySQLServerObject.Open()
+                If myConn.State <> ConnectionState.Open Then myConn.Open()
                 ' As in the OLE DB version, an empty or Nothing name returns the list of metadata
                 ' collections.
-                If Len(sSQL) > 0 Then
-                    GetSchema = mySQLServerObject.GetSchema(sSQL, sRestrictions)
+                If Len(sCollectionName) > 0 Then
+                    GetSchema = myConn.GetSchema(sCollectionName, sRestrictions)
                 Else
-                    GetSchema = mySQLServerObject.GetSchema()
+                    GetSchema = myConn.GetSchema()
                 End If
             Catch ex As Exception
                 GetSchema = Nothing
             Finally
-                mySQLServerObject.Close()
+                myConn.Close()
             End Try
         End Function
 
@@ -448,17 +448,17 @@ Namespace Data
         End Function
 
         Public Overrides Function ExecuteScalar(ByVal sSQL As String) As Long
-            Dim mySQLServerObject As OleDbConnection = DirectCast(Me.OpenConnection(), OleDbConnection)
+            Dim myConn As OleDbConnection = DirectCast(Me.OpenConnection(), OleDbConnection)
             Try
-                mySQLServerObject.Open()
+                myConn.Open()
                 ' Same conversion rules as the ODBC version: Nothing gives 0, and any failure is
                 ' reported and gives 0.
-                ExecuteScalar = New OleDbCommand(sSQL, mySQLServerObject).ExecuteScalar()
+                ExecuteScalar = New OleDbCommand(sSQL, myConn).ExecuteScalar()
             Catch ex As Exception
                 clsError.FormatErrorText(ex, sSQL)
                 ExecuteScalar = 0
             Finally
-                mySQLServerObject.Close()
+                myConn.Close()
 
             End Try
         End Function
@@ -466,19 +466,19 @@ Namespace Data
 
         Public Overrides Function GetSchema(ByVal sCollectionName As String, _
                                             ByRef sRestrictions As String()) As System.Data.DataTable
-            Dim mySQLServerObject As OleDbConnection = DirectCast(Me.OpenConnection(), OleDbConnection)
+            Dim myConn As OleDbConnection = DirectCast(Me.OpenConnection(), OleDbConnection)
             Try
-                mySQLServerObject.Open()
+                myConn.Open()
 
                 ' Len of Nothing is 0, so an empty or Nothing name returns the list of metadata
                 ' collections. Otherwise sRestrictions filters the named collection by position.
                 If Len(sCollectionName) > 0 Then
-                    GetSchema = mySQLServerObject.GetSchema(sCollectionName, sRestrictions)
+                    GetSchema = myConn.GetSchema(sCollectionName, sRestrictions)
                 Else
-                    GetSchema = mySQLServerObject.GetSchema
+                    GetSchema = myConn.GetSchema
                 End If
             Finally
-                mySQLServerObject.Close()
+                myConn.Close()
             End Try
         End Function
 
