@@ -172,14 +172,14 @@ Public Module clsLogToFile 'Write to log file b/c cannot write to System Log (to
         Dim comparer As AsmComparer = New AsmComparer()
         loadedAsm.Sort(comparer)
 
-        For Each frmMain As [Assembly] In loadedAsm
+        For Each asm As [Assembly] In loadedAsm
             ' The executable's own assembly is skipped by comparing its path to ExecutablePath,
             ' ignoring case. Its name and version are already in the header.
-            If frmMain.Location.ToUpper = Application.ExecutablePath.ToUpper Then
+            If asm.Location.ToUpper = Application.ExecutablePath.ToUpper Then
             Else
-                asmList += "Loaded Assembly:   " & frmMain.ToString & vbNewLine
+                asmList += "Loaded Assembly:   " & asm.ToString & vbNewLine
             End If
-        Next frmMain
+        Next asm
         Return asmList
     End Function
 

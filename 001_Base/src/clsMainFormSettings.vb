@@ -135,7 +135,6 @@ Public Class clsMainFormSettings
         If System.IO.File.Exists(sUsersApplicationDataPath & dt.TableName & ".resx") Then
             'Load The Datatable from Resources
             reader = New Resources.ResXResourceReader(sUsersApplicationDataPath & dt.TableName & ".resx")
-            reader.GetEnumerator()
             Dim d As IDictionaryEnumerator = reader.GetEnumerator
             Dim oD As DictionaryEntry
 

@@ -344,13 +344,9 @@ Public Class clsPrint
             AddHandler PrintDocument1.PrintPage, AddressOf GraphicPrint
             PrintDocument1.PrinterSettings.PrinterName = sPrinterName
 
-            Dim objPageSetup As New PageSetupDialog
-            Dim rawPaperSize As PaperSize
-
             For iPaperSizes As Integer = 0 To PrintDocument1.PrinterSettings.PaperSizes.Count - 1
                 If PrintDocument1.PrinterSettings.PaperSizes.Item(iPaperSizes).Kind.ToString() = sPaperName Then
-                    rawPaperSize = PrintDocument1.PrinterSettings.PaperSizes.Item(iPaperSizes)
-                    PrintDocument1.DefaultPageSettings.PaperSize = rawPaperSize
+                    PrintDocument1.DefaultPageSettings.PaperSize = PrintDocument1.PrinterSettings.PaperSizes.Item(iPaperSizes)
                 End If
             Next
             PrintDocument1.Print()
@@ -372,17 +368,17 @@ Public Class clsPrint
         ' px at 200 dpi gives 2000 (20 in). Against an 800 margin width the factor is 2.5.
         Dim width As Double = (img.Width * 100) / (img.HorizontalResolution)
         Dim height As Double = (img.Height * 100) / (img.VerticalResolution)
-        Dim iWidthFactor As Double = width / e.MarginBounds.Width
-        Dim iHeightFactor As Double = height / e.MarginBounds.Height
+        Dim dWidthFactor As Double = width / e.MarginBounds.Width
+        Dim dHeightFactor As Double = height / e.MarginBounds.Height
 
-        If iWidthFactor > 1 Or iHeightFactor > 1 Then
+        If dWidthFactor > 1 Or dHeightFactor > 1 Then
             ' The larger factor fits both sides inside the margins.
-            If iWidthFactor > iHeightFactor Then
-                width = width / iWidthFactor
-                height = height / iWidthFactor
+            If dWidthFactor > dHeightFactor Then
+                width = width / dWidthFactor
+                height = height / dWidthFactor
             Else
-                width = width / iHeightFactor
-                height = height / iHeightFactor
+                width = width / dHeightFactor
+                height = height / dHeightFactor
             End If
         End If
         If img.Width > img.Height Then
